@@ -81,6 +81,10 @@ Module GameServer
             End If
             Return New Reply("Not found", "404 Not Found")
         End If
+        ' The update installer is served from every game host, live or not.
+        If UrlPath = Settings("Installer") Then
+            Return New Reply("") With {.Type = "application/octet-stream", .Body = File.ReadAllBytes(Path.Combine(Dir, "Installer.exe"))}
+        End If
         ' A game server that is not live answers nothing useful, as one that is down.
         If Not Settings("LiveHosts").Split(","c).Contains(Host) Then Return New Reply("Service unavailable", "503 Service Unavailable")
         Dim Segments = UrlPath.Trim("/"c).Split("/"c)
@@ -88,8 +92,6 @@ Module GameServer
             Case "/alive.php" : Return New Reply("1")
             Case "/jeu/UIVersion.txt" : Return New Reply(Settings("Version"))
             Case "/roomstats/connected.txt" : Return New Reply(Settings("Players"))
-            Case Settings("Installer")
-                Return New Reply("") With {.Type = "application/octet-stream", .Body = File.ReadAllBytes(Path.Combine(Dir, "Installer.exe"))}
             Case "/"
                 Return New Reply("<html><body>" & Host & "</body></html>") With {.Type = "text/html; charset=utf-8"}
         End Select
