@@ -97,7 +97,7 @@ Public Class frmMain
         Me.WindowState = My.Settings.PrevState
         If Me.WindowState = FormWindowState.Normal Then
             If My.Settings.PrevSize.Width <> 100000 Then Me.Size = My.Settings.PrevSize
-            If My.Settings.PrevLocation.X <> 100000 Then Me.Location = My.Settings.PrevLocation
+            If My.Settings.PrevLocation.X <> 100000 Then Me.StartPosition = FormStartPosition.Manual : Me.Location = My.Settings.PrevLocation
         End If
         AddHandler SizeChanged, AddressOf frmMain_SizeChanged
         AddHandler LocationChanged, AddressOf frmMain_LocationChanged
