@@ -13,6 +13,7 @@ dotnet build -nologo -v q "$root/001_Cynevex/src/Cynevex.vbproj"
 mono "$here/bin/Debug/net48/GameServer.exe" "$port" "$@" &
 server=$!
 trap 'kill $server 2>/dev/null' EXIT
+trap 'exit 143' INT TERM
 for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$port) 2>/dev/null && break; sleep 0.2; done
 export http_proxy=http://127.0.0.1:$port MONO_BROWSER_ENGINE=webkit
 unset HTTP_PROXY no_proxy NO_PROXY
