@@ -61,6 +61,7 @@ Namespace System.Windows.Controls
             RaiseEvent Closing(Me, e)
             If e.Cancel Then Return
             _open.Remove(Me)
+            UnloadTree()
             RaiseEvent Closed(Me, EventArgs.Empty)
         End Sub
     End Class

@@ -655,7 +655,7 @@ Namespace System.Windows
         End Sub
 
         ' Keeps the parent link of an element put in a panel, a content or a child slot; in a
-        ' loaded tree the newcomer gets its Loaded.
+        ' loaded tree the newcomer gets its Loaded. An element has one parent at a time.
         Friend Sub Adopt(child As Object)
             Dim el = TryCast(child, UIElement)
             If el Is Nothing Then Return
@@ -668,7 +668,19 @@ Namespace System.Windows
 
         Friend Sub Disown(child As Object)
             Dim el = TryCast(child, UIElement)
-            If el IsNot Nothing AndAlso el.ParentElement Is Me Then el.ParentElement = Nothing
+            If el IsNot Nothing AndAlso el.ParentElement Is Me Then
+                el.ParentElement = Nothing
+                el.UnloadTree()
+            End If
+        End Sub
+
+        ' Out of the tree: the next entry raises Loaded again.
+        Friend Sub UnloadTree()
+            If Not IsLoadedInTree Then Return
+            IsLoadedInTree = False
+            For Each c In ChildElements()
+                c.UnloadTree()
+            Next
         End Sub
     End Class
 
