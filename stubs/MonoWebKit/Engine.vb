@@ -10,6 +10,10 @@ Public Class Engine
     Public Event LoadFinished As LoadFinishedEventHandler
 
     Public Function Load(handle As IntPtr, width As Integer, height As Integer) As Boolean
+        ' Mono's proxies are gone once the program ends: a WebBrowser not disposed by then must not
+        ' call Shutdown from its finalizer.
+        Dim host = Windows.Forms.Control.FromHandle(handle)
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() GC.SuppressFinalize(host)
         Return True
     End Function
 
