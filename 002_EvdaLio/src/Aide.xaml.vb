@@ -34,7 +34,7 @@ Partial Public NotInheritable Class Aide
         ' The active table's pages stay disabled while help is open; btnClose_Click enables them
         ' again.
         If Lobby.ActiveTable IsNot Nothing Then
-            CType(Lobby.ActiveTable._pages(), Control).IsEnabled = False
+            CType(Lobby.ActiveTable.btnAide, Control).IsEnabled = False
         End If
         _history.Add(page)
         LoadHelpPage(page, True)
@@ -241,7 +241,7 @@ Partial Public NotInheritable Class Aide
                                                      .LayoutRoot.Children.Remove(.HelpPanel)
                                                      .HelpPanel = Nothing
                                                      If Lobby.ActiveTable IsNot Nothing Then
-                                                         CType(Lobby.ActiveTable._pages(), Control).IsEnabled = True
+                                                         CType(Lobby.ActiveTable.btnAide, Control).IsEnabled = True
                                                      End If
                                                  End With
                                              End Sub)

@@ -44,4 +44,33 @@ Public NotInheritable Class AlphabetTable
 
 #End Region
 
+#Region "Accès"
+
+    ''' <summary>
+    ''' Number of letters: the codes 0 to GetLetterCount() - 1 of the word list are letters.
+    ''' </summary>
+    Public Function GetLetterCount() As Integer
+        Return alphLength
+    End Function
+
+    ''' <summary>
+    ''' Width in bits of each code of the compressed word list.
+    ''' </summary>
+    Public Function GetCodeBits() As Integer
+        Return codeBits
+    End Function
+
+    ''' <summary>
+    ''' Letter code by char code, -1 for a char that is not a letter.
+    ''' </summary>
+    Public Function GetCodes() As Integer()
+        Return codes
+    End Function
+
+    Public Function GetLetterValues() As Dictionary(Of Char, Integer)
+        Return letterValues
+    End Function
+
+#End Region
+
 End Class

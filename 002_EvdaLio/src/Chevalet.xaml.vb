@@ -216,8 +216,8 @@ Partial Public NotInheritable Class Chevalet
 	End Sub
 
 	Friend Function FindPieceBySlot(ByVal _Index As Integer) As Piece
-		' Index 3 looks up _TuilleEnMainDeLaPosition03. An empty slot yields Nothing.
-		Return CType(Chevalet.FindName("_TuilleEnMainDeLaPosition" & Format(_Index, "00")), Piece)
+		' Index 3 looks up P0003, the name Piece.Place gives slot 3. An empty slot yields Nothing.
+		Return CType(Chevalet.FindName("P00" & Format(_Index, "00")), Piece)
 
 	End Function
 
@@ -251,7 +251,7 @@ Partial Public NotInheritable Class Chevalet
 	End Sub
 
 	Private Sub Piece_DragStart(ByVal Piece_Drag As Piece)
-		Board.TableGrid.SetValue(Canvas.ZIndexProperty, 50)
+		Board.Rack.SetValue(Canvas.ZIndexProperty, 50)
 		Board.PlayGrid.SetValue(Canvas.ZIndexProperty, -100)
 	End Sub
 
@@ -264,7 +264,7 @@ Partial Public NotInheritable Class Chevalet
 				DeplacerTuille(Sender, Y)
 			Else
 				'Message au Plateau pour qu'il prenne le relais
-				If Board.PlayGrid.AccepterLettre(.Lettre, X, Y, False, True) Then
+				If Board.PlayGrid.TryPlacePiece(.Lettre, X, Y, False, True) Then
 					Dim IndexCase As Integer = .GetColumn()
 					RemovePiece(Sender)
 				Else
@@ -406,6 +406,13 @@ Partial Public NotInheritable Class Chevalet
 				FindPieceBySlot(i).SetLocked(_pleine)
 			End If
 		Next
+	End Sub
+
+	''' <summary>
+	''' Puts every tile's lock back in step with the table: locked unless it is the human's turn.
+	''' </summary>
+	Friend Sub RefreshPieces()
+		SetAllPiecesEnabled(Not Board.Actif)
 	End Sub
 
 

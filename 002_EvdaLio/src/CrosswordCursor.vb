@@ -76,16 +76,30 @@ Friend NotInheritable Class CrosswordCursor
         End With
         SyncInsertPosition()
         If wasDetached Then
-            Board.LayoutRoot.Children.Add(T)
+            Board.Grille.Children.Add(T)
         End If
         firstNewPiece = Board.PlacedPieces.Count
     End Sub
 
     Friend Sub DetachGlyph()
-        Board.LayoutRoot.Children.Remove(T)
+        Board.Grille.Children.Remove(T)
         ' Clearing Rect makes the next AttachToCell add T again.
         Rect = Nothing
         SetDirection(0)
+    End Sub
+
+    ''' <summary>
+    ''' The board's hidden text box: it takes the focus and the typed characters.
+    ''' </summary>
+    Friend Sub SetInputBox(ByVal box As TextBox)
+        InputBox = box
+    End Sub
+
+    ''' <summary>
+    ''' Takes the cursor off the board, as when a tile is picked up with the mouse.
+    ''' </summary>
+    Friend Sub Close()
+        DetachGlyph()
     End Sub
 
     Friend Sub SubscribeKeys()

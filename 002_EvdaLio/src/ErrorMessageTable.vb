@@ -3,7 +3,7 @@ Friend NotInheritable Class ErrorMessageTable
 #Region "Champs"
 
     Private ListErreurs As String()
-    Private info As i
+    Private info As MoveError
     Private message As String
 
 #End Region
@@ -23,6 +23,35 @@ Friend NotInheritable Class ErrorMessageTable
         ListErreurs(9) = My.Resources.Strings.ErrorGameTimeOut
         ListErreurs(10) = My.Resources.Strings.ErrorGamePlural
     End Sub
+
+#End Region
+
+#Region "Méthodes"
+
+    ''' <summary>
+    ''' Records why the current play is refused; None clears it.
+    ''' </summary>
+    Public Sub fk(ByVal reason As MoveError)
+        info = reason
+    End Sub
+
+    ''' <summary>
+    ''' Records the word an UnknownWord refusal names.
+    ''' </summary>
+    Public Sub fk(ByVal word As String)
+        message = word
+    End Sub
+
+    ''' <summary>
+    ''' The reason of the last refusal, shown after the player's name when the turn passes: the
+    ''' unknown word in the illegal-word text, else the list's text for the reason (Nothing for None).
+    ''' </summary>
+    Public Function GetPassText() As String
+        If info = MoveError.UnknownWord Then
+            Return String.Format(My.Resources.Strings.ErrorGameIllegalWord, message)
+        End If
+        Return ListErreurs(info)
+    End Function
 
 #End Region
 

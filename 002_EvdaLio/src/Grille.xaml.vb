@@ -472,7 +472,7 @@ Partial Public NotInheritable Class Grille
     ''' </summary>
     Private Sub OnPieceDrag(ByVal p_piece As Piece)
         'Lorsqu'on manipule et déplace une pièce sur la grille
-        Me.GameTable.__nc587fab6eca578737adca322().SetValue(Canvas.ZIndexProperty, -100)
+        Me.GameTable.Rack.SetValue(Canvas.ZIndexProperty, -100)
         Me.SetValue(Canvas.ZIndexProperty, 50)
     End Sub
 
@@ -876,7 +876,7 @@ Partial Public NotInheritable Class Grille
             For Each mot In WordsFormed
                 ' Words are looked up in lower case, and the first unknown one is reported in
                 ' upper case.
-                If Not Lobby.Bank.__n217367fe5d28d808a25fe7f5(mot.ToLower) Then
+                If Not Lobby.Bank.Contains(mot.ToLower) Then
                     UiHelpers.SharedInstance.fk(mot.ToUpper)
                     SubmitTurn(MoveError.UnknownWord)
                     Return
@@ -1013,13 +1013,13 @@ Partial Public NotInheritable Class Grille
                                 .[To] = 0.0
                                 .Duration = duree
                             End With
-                            With .__n039baa87177b4cb4dfac17f7()
+                            With .GrowAnimY
                                 .From = 1.0
                                 .[To] = 0.0
                                 .Duration = duree
                             End With
                         Case 4
-                            sb = .__nbf1565824ee281afec141a1b()
+                            sb = .SBExit
                             .GetExitAnim().Duration = duree
                     End Select
                 End With

@@ -288,6 +288,14 @@ Partial Public NotInheritable Class Joueur
         e.Handled = True
     End Sub
 
+    ''' <summary>
+    ''' Shows the player's word list again after words were added or cleared.
+    ''' </summary>
+    Public Sub RefreshWords()
+        WordsGrid.ItemsSource = Nothing
+        WordsGrid.ItemsSource = _words
+    End Sub
+
     Sub NotifyPropertyChanged(ByVal prop As String)
         'Envoie au propriétés liées au control
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(prop))

@@ -114,7 +114,7 @@ Partial Public NotInheritable Class Options
             Dim oldt As Table = Lobby.ActiveTable
 
             ' Active le TabControl Options
-            oldt.tabOptions.IsEnabled = True
+            oldt.btnOptions.IsEnabled = True
 
         End If
 
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class Options
         RemoveHandler CType(sender, DispatcherTimer).Tick, AddressOf OnDispatchDelayTick
 
         ' Pointeur sur le champs de saisie
-        Dim obj As TextBox = OptGen.TextBoxInput
+        Dim obj As TextBox = OptTable.txtNom
 
         ' Focus
         obj.Focus()

@@ -60,7 +60,7 @@ Implements IVisibilityTarget, INotifyPropertyChanged
     Public Function IsLoaded() As Boolean
         Return _isLoaded
     End Function
-    Public Sub SetLoaded(ByVal value As Boolean) Implements IVisibilityTarget.__n27315d473384ddce3f790c58
+    Public Sub SetLoaded(ByVal value As Boolean) Implements IVisibilityTarget.refreshOption
         _isLoaded = value
     End Sub
     Private Sub OptionsTable_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
@@ -238,6 +238,14 @@ Implements IVisibilityTarget, INotifyPropertyChanged
         AppSettings.SetSetting(AppSettings.NameKey07, BotCote)
         AppSettings.SetSetting(AppSettings.NameKey08, BotSpeed)
     End Sub
+
+    ''' <summary>
+    ''' Stores the panel's choices when the Options window is validated.
+    ''' </summary>
+    Public Function saveOption() As Boolean Implements IVisibilityTarget.saveOption
+        Save()
+        Return True
+    End Function
 
     ''' <summary>
     ''' Required by IVisibilityTarget; there is nothing to refresh here.

@@ -54,7 +54,7 @@ Implements IVisibilityTarget, INotifyPropertyChanged
     Public Function IsLoaded() As Boolean
         Return _isLoaded
     End Function
-    Public Sub SetLoaded(ByVal value As Boolean) Implements IVisibilityTarget.__n27315d473384ddce3f790c58
+    Public Sub SetLoaded(ByVal value As Boolean) Implements IVisibilityTarget.refreshOption
         _isLoaded = value
     End Sub
     ''' <summary>
@@ -106,6 +106,14 @@ Implements IVisibilityTarget, INotifyPropertyChanged
         AppSettings.SetSetting(CStr(AppSettings.SettingKey11), ShowStatusbar)
         AppSettings.SetSetting(CStr(AppSettings.SettingKey09), CheckVersion)
     End Sub
+
+    ''' <summary>
+    ''' Stores the panel's choices when the Options window is validated.
+    ''' </summary>
+    Public Function saveOption() As Boolean Implements IVisibilityTarget.saveOption
+        Save()
+        Return True
+    End Function
 
     Public Sub Refresh() Implements IVisibilityTarget.Refresh
     End Sub

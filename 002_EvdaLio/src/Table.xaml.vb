@@ -477,7 +477,7 @@ Partial Public NotInheritable Class Table
             End With
             For Each aP As Joueur In _players
                 If aP.IsBotActive() Then
-                    aP._words.ClearWords()
+                    aP._words.Clear()
                     aP.RefreshWords()
                     aP.Bonus = String.Empty
                     PlayGrid.BonusCounts(aP.Pos) = 0
@@ -522,7 +522,7 @@ Partial Public NotInheritable Class Table
         Helpers.RestartMedia(Lobby.Current.SndRate)
         ' The player's name is added in front of the pass text only for seats other than 0.
         TchatTable.AppendMessage(If(_currentPlayer <> 0, _players(_currentPlayer).PlayerName & StringLookup.LoadString(-2087663035), String.Empty) & _
-                                 Helpers.SharedInstance.GetPassText(), False, Palette.BorderBrush, FontWeights.Normal, False, False)
+                                 Helpers.SharedInstance.GetPassText(), False, BrushPalette.BorderBrush, FontWeights.Normal, False, False)
         Dim previousPlayer As Integer = _currentPlayer
         _currentPlayer = GetNextPlayer(previousPlayer)
         ' A full round of passes ends play. The first pass records who passed, and when the turn
@@ -788,7 +788,7 @@ Partial Public NotInheritable Class Table
         EndRound()
         _resultDialog = New Resultat(Me)
         With _resultDialog
-            With .GetResultText()
+            With .tbkResultat
                 If isDraw Then
                     ' The draw text is padded with 15 spaces.
                     .Text = My.Resources.Strings.GameResultDlgEq & Space(15)
@@ -981,6 +981,15 @@ Partial Public NotInheritable Class Table
     End Sub
 #End Region
 #Region "Gestion de la direction du jeu"
+    ''' <summary>
+    ''' Readies a robot's turn: the solver is made on the first one (it reads this table, so the table
+    ''' must be the active one), and the robot seems to think for the bot speed setting, in seconds.
+    ''' </summary>
+    Private Sub PrepareBotTurn()
+        If _solver Is Nothing Then _solver = New Solver()
+        _robotDelay = TimeSpan.FromSeconds(CInt(AppSettings.GetOrAddSetting(AppSettings.NameKey08, 2)))
+    End Sub
+
     Public Sub StartSolver()
         _calcRunCount += 1
         _calcStart = Now

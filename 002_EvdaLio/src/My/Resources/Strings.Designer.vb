@@ -534,5 +534,17 @@ Namespace My.Resources
                 Return ResourceManager.GetString(EncryptedResources.LoadString(-2087664758), resourceCulture)
             End Get
         End Property
+
+        Public Shared ReadOnly Property LanguageFrench() As String
+            Get
+                Return ResourceManager.GetString("LanguageFrench", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property MentionDef() As String
+            Get
+                Return ResourceManager.GetString("MentionDef", resourceCulture)
+            End Get
+        End Property
     End Class
 End Namespace
