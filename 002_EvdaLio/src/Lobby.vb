@@ -41,10 +41,17 @@ Public NotInheritable Class Lobby
         AddHandler loader.DoWork, AddressOf LoadWords
         AddHandler loader.RunWorkerCompleted, AddressOf WordsLoaded
         loader.RunWorkerAsync()
+        InitializeLetterTables()
+        RequestTableRefresh()
+    End Sub
+
+    ''' <summary>
+    ''' The letters of the language and their tile counts, which the racks and the robot read.
+    ''' </summary>
+    Private Shared Sub InitializeLetterTables()
         Chevalet.InitializeTables()
         Placement.BuildCombinationTable()
         Placement.Alphabet = Chevalet.LetterCodes.ToDictionary(Function(p) p.Key.ToLower(), Function(p) p.Value)
-        RequestTableRefresh()
     End Sub
 
     ''' <summary>
