@@ -206,9 +206,12 @@ Namespace System.Windows
             If ComponentBuilder IsNot Nothing Then ComponentBuilder.Invoke(component, resourceLocator)
         End Sub
 
-        ' There is no package of resource files: every address is missing.
+        ' The application package's files are the files in the program's folder: "content/a.txt"
+        ' is <program folder>/content/a.txt. A missing file gives Nothing.
         Public Shared Function GetResourceStream(uriResource As Uri) As Resources.StreamResourceInfo
-            Return Nothing
+            Dim path = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, uriResource.OriginalString.TrimStart("/"c))
+            If Not IO.File.Exists(path) Then Return Nothing
+            Return New Resources.StreamResourceInfo(IO.File.OpenRead(path), Nothing)
         End Function
     End Class
 
