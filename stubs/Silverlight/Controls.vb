@@ -30,20 +30,11 @@ Namespace System.Windows.Controls
         Horizontal
     End Enum
 
-    Public Enum ScrollBarVisibility
-        Disabled
-        Auto
-        Hidden
-        Visible
-    End Enum
-
     Public Class Control
         Inherits FrameworkElement
         Private Shared _focused As Control
 
         Public Property IsEnabled As Boolean = True
-        Public Property IsTabStop As Boolean = True
-        Public Property TabIndex As Integer = Integer.MaxValue
         Public Property Background As Brush
         Public Property Foreground As Brush = New SolidColorBrush(Colors.Black)
         Public Property BorderBrush As Brush
@@ -53,14 +44,6 @@ Namespace System.Windows.Controls
         Public Property FontFamily As FontFamily
         Public Property FontWeight As FontWeight = FontWeights.Normal
         Public Property FontStyle As FontStyle
-        Public Property HorizontalContentAlignment As HorizontalAlignment
-        Public Property VerticalContentAlignment As VerticalAlignment
-
-        Friend Shared ReadOnly Property FocusedControl As Control
-            Get
-                Return _focused
-            End Get
-        End Property
 
         ' The focus moves here: the control that had it gets LostFocus, this one GotFocus.
         Public Function Focus() As Boolean
@@ -156,8 +139,6 @@ Namespace System.Windows.Controls
     Public NotInheritable Class RowDefinition
         Inherits DependencyObject
         Public Property Height As New GridLength(1, GridUnitType.Star)
-        Public Property MinHeight As Double
-        Public Property MaxHeight As Double = Double.PositiveInfinity
         Public ReadOnly Property ActualHeight As Double
             Get
                 Return If(Height.GridUnitType = GridUnitType.Pixel, Height.Value, 0)
@@ -168,8 +149,6 @@ Namespace System.Windows.Controls
     Public NotInheritable Class ColumnDefinition
         Inherits DependencyObject
         Public Property Width As New GridLength(1, GridUnitType.Star)
-        Public Property MinWidth As Double
-        Public Property MaxWidth As Double = Double.PositiveInfinity
         Public ReadOnly Property ActualWidth As Double
             Get
                 Return If(Width.GridUnitType = GridUnitType.Pixel, Width.Value, 0)
@@ -189,45 +168,15 @@ Namespace System.Windows.Controls
         Inherits Panel
         Public Shared ReadOnly RowProperty As DependencyProperty = DependencyProperty.RegisterAttached("Row", GetType(Integer), GetType(Grid), Nothing)
         Public Shared ReadOnly ColumnProperty As DependencyProperty = DependencyProperty.RegisterAttached("Column", GetType(Integer), GetType(Grid), Nothing)
-        Public Shared ReadOnly RowSpanProperty As DependencyProperty = DependencyProperty.RegisterAttached("RowSpan", GetType(Integer), GetType(Grid), New PropertyMetadata(1))
         Public Shared ReadOnly ColumnSpanProperty As DependencyProperty = DependencyProperty.RegisterAttached("ColumnSpan", GetType(Integer), GetType(Grid), New PropertyMetadata(1))
 
         Public ReadOnly Property RowDefinitions As New RowDefinitionCollection
         Public ReadOnly Property ColumnDefinitions As New ColumnDefinitionCollection
-        Public Property ShowGridLines As Boolean
-
-        Public Shared Function GetRow(element As FrameworkElement) As Integer
-            Return CInt(element.GetValue(RowProperty))
-        End Function
-        Public Shared Sub SetRow(element As FrameworkElement, value As Integer)
-            element.SetValue(RowProperty, value)
-        End Sub
-        Public Shared Function GetColumn(element As FrameworkElement) As Integer
-            Return CInt(element.GetValue(ColumnProperty))
-        End Function
-        Public Shared Sub SetColumn(element As FrameworkElement, value As Integer)
-            element.SetValue(ColumnProperty, value)
-        End Sub
     End Class
 
     Public Class Canvas
         Inherits Panel
         Public Shared ReadOnly ZIndexProperty As DependencyProperty = DependencyProperty.RegisterAttached("ZIndex", GetType(Integer), GetType(Canvas), Nothing)
-        Public Shared ReadOnly LeftProperty As DependencyProperty = DependencyProperty.RegisterAttached("Left", GetType(Double), GetType(Canvas), Nothing)
-        Public Shared ReadOnly TopProperty As DependencyProperty = DependencyProperty.RegisterAttached("Top", GetType(Double), GetType(Canvas), Nothing)
-
-        Public Shared Function GetZIndex(element As UIElement) As Integer
-            Return CInt(element.GetValue(ZIndexProperty))
-        End Function
-        Public Shared Sub SetZIndex(element As UIElement, value As Integer)
-            element.SetValue(ZIndexProperty, value)
-        End Sub
-        Public Shared Sub SetLeft(element As UIElement, length As Double)
-            element.SetValue(LeftProperty, length)
-        End Sub
-        Public Shared Sub SetTop(element As UIElement, length As Double)
-            element.SetValue(TopProperty, length)
-        End Sub
     End Class
 
     Public Class StackPanel
@@ -241,7 +190,6 @@ Namespace System.Windows.Controls
         Public Property Background As Brush
         Public Property BorderBrush As Brush
         Public Property BorderThickness As Thickness
-        Public Property CornerRadius As CornerRadius
         Public Property Padding As Thickness
 
         Public Property Child As UIElement
@@ -290,8 +238,6 @@ Namespace System.Windows.Controls
         Public Property FontWeight As FontWeight = FontWeights.Normal
         Public Property FontStyle As FontStyle
         Public Property TextAlignment As TextAlignment = TextAlignment.Left
-        Public Property TextWrapping As TextWrapping = TextWrapping.NoWrap
-        Public Property Padding As Thickness
     End Class
 
     Public Class TextBox
@@ -299,10 +245,6 @@ Namespace System.Windows.Controls
         Private _text As String = String.Empty
 
         Public Property IsReadOnly As Boolean
-        Public Property MaxLength As Integer
-        Public Property AcceptsReturn As Boolean
-        Public Property TextWrapping As TextWrapping = TextWrapping.NoWrap
-        Public Property TextAlignment As TextAlignment = TextAlignment.Left
         Public Property SelectionBackground As Brush
         Public Property SelectionForeground As Brush
         Public Property SelectionStart As Integer
@@ -324,19 +266,9 @@ Namespace System.Windows.Controls
             End Set
         End Property
 
-        Public ReadOnly Property SelectedText As String
-            Get
-                Return _text.Substring(SelectionStart, SelectionLength)
-            End Get
-        End Property
-
         Public Sub [Select](start As Integer, length As Integer)
             SelectionStart = Math.Min(start, _text.Length)
             SelectionLength = Math.Min(length, _text.Length - SelectionStart)
-        End Sub
-
-        Public Sub SelectAll()
-            [Select](0, _text.Length)
         End Sub
     End Class
 
@@ -348,27 +280,18 @@ Namespace System.Windows.Controls
 
     Public Enum MediaElementState
         Closed
-        Opening
-        Buffering
         Playing
-        Paused
         Stopped
     End Enum
 
-    ' Plays nothing: keeps its source, position, volume and state.
+    ' Plays nothing: keeps its source, position and state.
     Public NotInheritable Class MediaElement
         Inherits FrameworkElement
         Public Property Source As Uri
         Public Property Position As TimeSpan
-        Public Property Volume As Double = 0.5
-        Public Property IsMuted As Boolean
-        Public Property AutoPlay As Boolean = True
         Public Property CurrentState As MediaElementState = MediaElementState.Closed
         Public Sub Play()
             CurrentState = MediaElementState.Playing
-        End Sub
-        Public Sub Pause()
-            CurrentState = MediaElementState.Paused
         End Sub
         Public Sub [Stop]()
             Position = TimeSpan.Zero
@@ -382,11 +305,6 @@ Namespace System.Windows.Controls
 
     Public Class CheckBox
         Inherits ToggleButton
-    End Class
-
-    Public Class RadioButton
-        Inherits ToggleButton
-        Public Property GroupName As String
     End Class
 
     ' Items that are elements get their parent link, like panel children.
@@ -423,8 +341,6 @@ Namespace System.Windows.Controls
             Items = New ItemCollection(Me)
         End Sub
         Public ReadOnly Property Items As ItemCollection
-        Public Property ItemsSource As IEnumerable
-        Public Property DisplayMemberPath As String
         Friend Overrides Function ChildElements() As IEnumerable(Of UIElement)
             Return Items.OfType(Of UIElement)()
         End Function
@@ -435,33 +351,13 @@ Namespace System.Windows.Controls
         Public Property IsDropDownOpen As Boolean
     End Class
 
-    Public Class ComboBoxItem
-        Inherits ListBoxItem
-    End Class
-
-    Public Class ListBox
-        Inherits Selector
-    End Class
-
-    Public Class ListBoxItem
-        Inherits ContentControl
-        Public Property IsSelected As Boolean
-    End Class
-
     Public Class ScrollViewer
         Inherits ContentControl
-        Public Property VerticalScrollBarVisibility As ScrollBarVisibility = ScrollBarVisibility.Visible
-        Public Property HorizontalScrollBarVisibility As ScrollBarVisibility = ScrollBarVisibility.Disabled
         Public ReadOnly Property VerticalOffset As Double
-        Public ReadOnly Property HorizontalOffset As Double
         ' Nothing is measured, so there is nothing to scroll.
         Public ReadOnly Property ScrollableHeight As Double
-        Public ReadOnly Property ScrollableWidth As Double
         Public Sub ScrollToVerticalOffset(offset As Double)
             _VerticalOffset = Math.Max(0, Math.Min(offset, ScrollableHeight))
-        End Sub
-        Public Sub ScrollToHorizontalOffset(offset As Double)
-            _HorizontalOffset = Math.Max(0, Math.Min(offset, ScrollableWidth))
         End Sub
     End Class
 
@@ -470,9 +366,6 @@ Namespace System.Windows.Controls
         Public Shared Sub SetToolTip(element As DependencyObject, value As Object)
             element.SetValue(ToolTipProperty, value)
         End Sub
-        Public Shared Function GetToolTip(element As DependencyObject) As Object
-            Return element.GetValue(ToolTipProperty)
-        End Function
     End Class
 
     ' No dialog is shown: the user's choice is FileName, which the host sets beforehand (Nothing
@@ -481,12 +374,6 @@ Namespace System.Windows.Controls
         Public Shared Property FileName As String
         Public Property DefaultExt As String
         Public Property Filter As String
-        Public Property FilterIndex As Integer = 1
-        Public ReadOnly Property SafeFileName As String
-            Get
-                Return IO.Path.GetFileName(FileName)
-            End Get
-        End Property
         Public Function ShowDialog() As Boolean?
             Return FileName IsNot Nothing
         End Function
@@ -520,10 +407,8 @@ Namespace System.Windows.Controls.Primitives
         Inherits ButtonBase
         Private _isChecked As Boolean? = False
 
-        Public Property IsThreeState As Boolean
         Public Event Checked As RoutedEventHandler
         Public Event Unchecked As RoutedEventHandler
-        Public Event Indeterminate As RoutedEventHandler
 
         Public Property IsChecked As Boolean?
             Get
@@ -533,22 +418,16 @@ Namespace System.Windows.Controls.Primitives
                 If Nullable.Equals(value, _isChecked) Then Return
                 _isChecked = value
                 Dim e As New RoutedEventArgs With {.OriginalSource = Me}
-                If Not value.HasValue Then
-                    RaiseEvent Indeterminate(Me, e)
-                ElseIf value.Value Then
+                If value = True Then
                     RaiseEvent Checked(Me, e)
-                Else
+                ElseIf value = False Then
                     RaiseEvent Unchecked(Me, e)
                 End If
             End Set
         End Property
 
         Protected Overrides Sub OnClick()
-            If _isChecked = True Then
-                IsChecked = If(IsThreeState, CType(Nothing, Boolean?), False)
-            Else
-                IsChecked = _isChecked.HasValue
-            End If
+            IsChecked = Not _isChecked = True
             MyBase.OnClick()
         End Sub
     End Class
@@ -572,9 +451,6 @@ Namespace System.Windows.Controls.Primitives
                 Dim added As New List(Of Object)
                 If old IsNot Nothing Then removed.Add(old)
                 If value >= 0 Then added.Add(Items(value))
-                For Each it In Items.OfType(Of ListBoxItem)()
-                    it.IsSelected = (value >= 0 AndAlso it Is Items(value))
-                Next
                 OnSelectionChanged(New SelectionChangedEventArgs(removed, added) With {.OriginalSource = Me})
             End Set
         End Property

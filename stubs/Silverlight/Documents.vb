@@ -19,7 +19,6 @@ Namespace System.Windows.Documents
         Friend Owner As Object
 
         Public Property FontSize As Double = 11
-        Public Property FontFamily As FontFamily
         Public Property FontWeight As FontWeight = FontWeights.Normal
         Public Property FontStyle As FontStyle
         Public Property FontStretch As FontStretch
@@ -63,12 +62,6 @@ Namespace System.Windows.Documents
             Return pos
         End Function
 
-        Public ReadOnly Property ElementStart As TextPointer
-            Get
-                Return New TextPointer(Root(), StartOffset())
-            End Get
-        End Property
-
         Public ReadOnly Property ContentStart As TextPointer
             Get
                 Return New TextPointer(Root(), StartOffset() + 1)
@@ -90,7 +83,6 @@ Namespace System.Windows.Documents
 
     Public MustInherit Class Block
         Inherits TextElement
-        Public Property TextAlignment As TextAlignment = TextAlignment.Left
     End Class
 
     Public NotInheritable Class Paragraph
@@ -146,11 +138,9 @@ Namespace System.Windows.Documents
         Public Property TargetName As String
         Public Property Command As ICommand
         Public Property CommandParameter As Object
-        Public Event Click As RoutedEventHandler
 
-        ' A user's click: Click, then the command.
+        ' A user's click runs the command.
         Public Sub RaiseClick()
-            RaiseEvent Click(Me, New RoutedEventArgs With {.OriginalSource = Me})
             If Command IsNot Nothing AndAlso Command.CanExecute(CommandParameter) Then Command.Execute(CommandParameter)
         End Sub
     End Class
@@ -382,10 +372,7 @@ Namespace System.Windows.Controls
         Public ReadOnly Property Blocks As Documents.BlockCollection
         Public ReadOnly Property Selection As Documents.TextSelection
         Public Property IsReadOnly As Boolean
-        Public Property AcceptsReturn As Boolean = True
-        Public Property TextWrapping As TextWrapping = TextWrapping.Wrap
         Public Property Xaml As String = String.Empty
-        Public Property VerticalScrollBarVisibility As ScrollBarVisibility = ScrollBarVisibility.Auto
         Public ReadOnly Property VerticalOffset As Double
 
         Public ReadOnly Property ContentStart As Documents.TextPointer

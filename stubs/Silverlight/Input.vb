@@ -80,28 +80,12 @@ Namespace System.Windows.Input
         Unknown = 255
     End Enum
 
-    <Flags>
-    Public Enum ModifierKeys
-        None = 0
-        Alt = 1
-        Control = 2
-        Shift = 4
-        Windows = 8
-    End Enum
-
-    ' The keys held down, as the host says.
-    Public NotInheritable Class Keyboard
-        Public Shared Property Modifiers As ModifierKeys
-    End Class
-
     Public NotInheritable Class KeyEventArgs
         Inherits RoutedEventArgs
-        Public Sub New(key As Key, Optional platformKeyCode As Integer = 0)
+        Public Sub New(key As Key)
             Me.Key = key
-            Me.PlatformKeyCode = platformKeyCode
         End Sub
         Public ReadOnly Property Key As Key
-        Public ReadOnly Property PlatformKeyCode As Integer
         Public Property Handled As Boolean
     End Class
 
@@ -124,7 +108,6 @@ Namespace System.Windows.Input
             MyBase.New(position)
         End Sub
         Public Property Handled As Boolean
-        Public Property ClickCount As Integer = 1
     End Class
 
     Public NotInheritable Class Cursor
@@ -138,7 +121,7 @@ Namespace System.Windows.Input
     End Class
 
     Public NotInheritable Class Cursors
-        Private Shared ReadOnly _arrow As New Cursor("Arrow"), _hand As New Cursor("Hand"), _ibeam As New Cursor("IBeam"), _wait As New Cursor("Wait")
+        Private Shared ReadOnly _arrow As New Cursor("Arrow"), _hand As New Cursor("Hand")
         Public Shared ReadOnly Property Arrow As Cursor
             Get
                 Return _arrow
@@ -149,22 +132,6 @@ Namespace System.Windows.Input
                 Return _hand
             End Get
         End Property
-        Public Shared ReadOnly Property IBeam As Cursor
-            Get
-                Return _ibeam
-            End Get
-        End Property
-        Public Shared ReadOnly Property Wait As Cursor
-            Get
-                Return _wait
-            End Get
-        End Property
-    End Class
-
-    Public NotInheritable Class FocusManager
-        Public Shared Function GetFocusedElement() As Object
-            Return Controls.Control.FocusedControl
-        End Function
     End Class
 
 End Namespace

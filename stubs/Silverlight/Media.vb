@@ -44,21 +44,10 @@ Namespace System.Windows.Media
                 Return Color.FromArgb(0, 255, 255, 255)
             End Get
         End Property
-        Public Shared ReadOnly Property Gray As Color
-            Get
-                Return Color.FromArgb(255, 128, 128, 128)
-            End Get
-        End Property
-        Public Shared ReadOnly Property Red As Color
-            Get
-                Return Color.FromArgb(255, 255, 0, 0)
-            End Get
-        End Property
     End Class
 
     Public MustInherit Class Brush
         Inherits DependencyObject
-        Public Property Opacity As Double = 1
     End Class
 
     Public NotInheritable Class SolidColorBrush
@@ -118,17 +107,6 @@ Namespace System.Windows.Media
         End Function
     End Class
 
-    Public NotInheritable Class RotateTransform
-        Inherits Transform
-        Public Property Angle As Double
-        Public Property CenterX As Double
-        Public Property CenterY As Double
-        Public Overrides Function Transform(point As Point) As Point
-            Dim r = Angle * Math.PI / 180, dx = point.X - CenterX, dy = point.Y - CenterY
-            Return New Point(CenterX + dx * Math.Cos(r) - dy * Math.Sin(r), CenterY + dx * Math.Sin(r) + dy * Math.Cos(r))
-        End Function
-    End Class
-
     Public NotInheritable Class TransformCollection
         Inherits Collection(Of Transform)
     End Class
@@ -144,28 +122,14 @@ Namespace System.Windows.Media
         End Function
     End Class
 
-    Public MustInherit Class Projection
-        Inherits DependencyObject
-    End Class
-
     Public NotInheritable Class PlaneProjection
-        Inherits Projection
-        Public Property RotationX As Double
-        Public Property RotationY As Double
-        Public Property RotationZ As Double
-        Public Property CenterOfRotationX As Double = 0.5
-        Public Property CenterOfRotationY As Double = 0.5
+        Inherits DependencyObject
     End Class
 
     Public NotInheritable Class VisualTreeHelper
         ' Nothing is laid out, so no element is at any point.
         Public Shared Function FindElementsInHostCoordinates(intersectingPoint As Point, subtree As UIElement) As IEnumerable(Of UIElement)
             Return New List(Of UIElement)
-        End Function
-
-        Public Shared Function GetParent(reference As DependencyObject) As DependencyObject
-            Dim el = TryCast(reference, UIElement)
-            Return If(el Is Nothing, Nothing, el.ParentElement)
         End Function
     End Class
 
@@ -185,39 +149,14 @@ End Namespace
 
 Namespace System.Windows.Media.Animation
 
-    Public Enum EasingMode
-        EaseOut
-        EaseIn
-        EaseInOut
-    End Enum
-
-    Public MustInherit Class EasingFunctionBase
-        Inherits DependencyObject
-        Public Property EasingMode As EasingMode
-    End Class
-
     Public NotInheritable Class BackEase
-        Inherits EasingFunctionBase
+        Inherits DependencyObject
         Public Property Amplitude As Double = 1
-    End Class
-
-    Public NotInheritable Class BounceEase
-        Inherits EasingFunctionBase
-        Public Property Bounces As Integer = 3
-        Public Property Bounciness As Double = 2
-    End Class
-
-    Public NotInheritable Class ElasticEase
-        Inherits EasingFunctionBase
-        Public Property Oscillations As Integer = 3
-        Public Property Springiness As Double = 3
     End Class
 
     Public MustInherit Class Timeline
         Inherits DependencyObject
-        Public Property Duration As Duration = Duration.Automatic
-        Public Property BeginTime As TimeSpan? = TimeSpan.Zero
-        Public Property AutoReverse As Boolean
+        Public Property Duration As Duration
         Public Event Completed As EventHandler
 
         Protected Sub RaiseCompleted()
@@ -229,15 +168,12 @@ Namespace System.Windows.Media.Animation
         Inherits Timeline
         Public Property From As Double?
         Public Property [To] As Double?
-        Public Property By As Double?
-        Public Property EasingFunction As EasingFunctionBase
     End Class
 
     Public NotInheritable Class ColorAnimation
         Inherits Timeline
         Public Property From As Color?
         Public Property [To] As Color?
-        Public Property EasingFunction As EasingFunctionBase
     End Class
 
     Public NotInheritable Class TimelineCollection
@@ -250,7 +186,6 @@ Namespace System.Windows.Media.Animation
         Inherits Timeline
         Private Shared ReadOnly TargetProperty As DependencyProperty = DependencyProperty.RegisterAttached("Target", GetType(DependencyObject), GetType(Storyboard), Nothing)
         Private Shared ReadOnly TargetPathProperty As DependencyProperty = DependencyProperty.RegisterAttached("TargetProperty", GetType(PropertyPath), GetType(Storyboard), Nothing)
-        Private Shared ReadOnly TargetNameProperty As DependencyProperty = DependencyProperty.RegisterAttached("TargetName", GetType(String), GetType(Storyboard), Nothing)
 
         Public ReadOnly Property Children As New TimelineCollection
 
@@ -261,22 +196,12 @@ Namespace System.Windows.Media.Animation
         Public Sub [Stop]()
         End Sub
 
-        Public Sub Pause()
-        End Sub
-
-        Public Sub [Resume]()
-        End Sub
-
         Public Shared Sub SetTarget(element As Timeline, target As DependencyObject)
             element.SetValue(TargetProperty, target)
         End Sub
 
         Public Shared Sub SetTargetProperty(element As Timeline, path As PropertyPath)
             element.SetValue(TargetPathProperty, path)
-        End Sub
-
-        Public Shared Sub SetTargetName(element As Timeline, name As String)
-            element.SetValue(TargetNameProperty, name)
         End Sub
     End Class
 
@@ -287,15 +212,10 @@ Namespace System.Windows.Shapes
     Public MustInherit Class Shape
         Inherits FrameworkElement
         Public Property Fill As Media.Brush
-        Public Property Stroke As Media.Brush
-        Public Property StrokeThickness As Double = 1
-        Public Property Stretch As Media.Stretch
     End Class
 
     Public NotInheritable Class Rectangle
         Inherits Shape
-        Public Property RadiusX As Double
-        Public Property RadiusY As Double
     End Class
 
     Public NotInheritable Class Ellipse

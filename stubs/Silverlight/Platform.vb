@@ -7,10 +7,6 @@ Imports System.Reflection
 Namespace System.Windows.Threading
 
     Public NotInheritable Class DispatcherOperation
-        Friend Sub New(result As Object)
-            Me.Result = result
-        End Sub
-        Public ReadOnly Property Result As Object
     End Class
 
     ' BeginInvoke runs the call at once, on the caller's thread.
@@ -20,19 +16,16 @@ Namespace System.Windows.Threading
 
         Public Function BeginInvoke(a As Action) As DispatcherOperation
             a()
-            Return New DispatcherOperation(Nothing)
+            Return New DispatcherOperation
         End Function
 
         Public Function BeginInvoke(d As [Delegate], ParamArray args As Object()) As DispatcherOperation
             Try
-                Return New DispatcherOperation(d.DynamicInvoke(args))
+                d.DynamicInvoke(args)
+                Return New DispatcherOperation
             Catch ex As TargetInvocationException
                 Throw ex.InnerException
             End Try
-        End Function
-
-        Public Function CheckAccess() As Boolean
-            Return True
         End Function
     End Class
 
@@ -76,36 +69,10 @@ Namespace System.Windows.Browser
     <AttributeUsage(AttributeTargets.Method Or AttributeTargets.Property Or AttributeTargets.Event)>
     Public NotInheritable Class ScriptableMemberAttribute
         Inherits Attribute
-        Public Property ScriptAlias As String
-    End Class
-
-    <AttributeUsage(AttributeTargets.Class)>
-    Public NotInheritable Class ScriptableTypeAttribute
-        Inherits Attribute
-    End Class
-
-    Public Class ScriptObject
-        Private ReadOnly _properties As New Dictionary(Of String, Object)
-
-        Public Overridable Function GetProperty(name As String) As Object
-            Dim v As Object = Nothing
-            _properties.TryGetValue(name, v)
-            Return v
-        End Function
-
-        Public Overridable Sub SetProperty(name As String, value As Object)
-            _properties(name) = value
-        End Sub
-
-        ' A script function call: answered by HtmlPage.ScriptHost, Nothing without one.
-        Public Function Invoke(name As String, ParamArray args As Object()) As Object
-            Return HtmlPage.CallScript(name, args)
-        End Function
     End Class
 
     ' An element of the page: its id, tag, attributes and children.
     Public NotInheritable Class HtmlElement
-        Inherits ScriptObject
         Private ReadOnly _attributes As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
         Public Sub New(tagName As String, Optional id As String = Nothing)
@@ -126,22 +93,9 @@ Namespace System.Windows.Browser
         Public Sub SetAttribute(name As String, value As String)
             _attributes(name) = value
         End Sub
-
-        Public Sub SetStyleAttribute(name As String, value As String)
-            _attributes("style:" & name) = value
-        End Sub
-
-        Public Sub Focus()
-            HtmlPage.Document.FocusedElement = Me
-        End Sub
-
-        Public Sub AppendChild(element As HtmlElement)
-            Children.Add(element)
-        End Sub
     End Class
 
     Public NotInheritable Class HtmlDocument
-        Inherits ScriptObject
         Private _uri As Uri
 
         Friend Sub New()
@@ -150,7 +104,6 @@ Namespace System.Windows.Browser
         ' The page's query string; setting DocumentUri fills it from the address.
         Public ReadOnly Property QueryString As IDictionary(Of String, String) = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Public ReadOnly Property Body As New HtmlElement("body")
-        Public Property FocusedElement As HtmlElement
 
         Public Property DocumentUri As Uri
             Get
@@ -179,15 +132,9 @@ Namespace System.Windows.Browser
             End While
             Return Nothing
         End Function
-
-        Public Function CreateElement(tagName As String) As HtmlElement
-            Return New HtmlElement(tagName)
-        End Function
     End Class
 
     Public NotInheritable Class HtmlWindow
-        Inherits ScriptObject
-
         Friend Sub New()
         End Sub
 
@@ -196,27 +143,15 @@ Namespace System.Windows.Browser
             Return HtmlPage.CallScript(code, New Object() {})
         End Function
 
-        ' Navigations asked for, in order (nothing is loaded).
-        Public ReadOnly Property Navigations As New List(Of Uri)
-
-        Public Sub Navigate(navigateToUri As Uri)
-            Navigations.Add(navigateToUri)
-        End Sub
-
-        Public Function Navigate(navigateToUri As Uri, target As String) As HtmlWindow
-            Navigations.Add(navigateToUri)
-            Return Me
+        ' A call of the page's script function: answered by HtmlPage.ScriptHost.
+        Public Function Invoke(name As String, ParamArray args As Object()) As Object
+            Return HtmlPage.CallScript(name, args)
         End Function
-
-        Public Sub Alert(alertText As String)
-            HtmlPage.CallScript("alert", New Object() {alertText})
-        End Sub
     End Class
 
     Public NotInheritable Class HtmlPage
         Private Shared ReadOnly _document As New HtmlDocument
         Private Shared ReadOnly _window As New HtmlWindow
-        Private Shared ReadOnly _plugin As New HtmlElement("object")
         Private Shared ReadOnly _scriptable As New Dictionary(Of String, Object)
 
         Public Shared ReadOnly Property Document As HtmlDocument
@@ -230,14 +165,6 @@ Namespace System.Windows.Browser
                 Return _window
             End Get
         End Property
-
-        Public Shared ReadOnly Property Plugin As HtmlElement
-            Get
-                Return _plugin
-            End Get
-        End Property
-
-        Public Shared Property IsEnabled As Boolean = True
 
         ' The page's script engine, given by the host: it gets a function name (or, from Eval,
         ' the script text) with its arguments and returns the result.

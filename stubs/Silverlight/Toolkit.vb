@@ -2,34 +2,18 @@
 ' DataGrid, GridSplitter, NumericUpDown, DomainUpDown, BusyIndicator, ContextMenu, MenuItem,
 ' ScrollViewerExtensions): plain objects that keep their values; no drawing.
 Imports System.Collections.ObjectModel
-Imports System.ComponentModel
 Imports System.Windows.Controls.Primitives
-Imports System.Windows.Input
 
 Namespace System.Windows.Controls
 
-    Public Delegate Sub RoutedPropertyChangedEventHandler(Of T)(sender As Object, e As RoutedPropertyChangedEventArgs(Of T))
-
-    Public Class RoutedPropertyChangedEventArgs(Of T)
-        Inherits RoutedEventArgs
-        Public Sub New(oldValue As T, newValue As T)
-            Me.OldValue = oldValue
-            Me.NewValue = newValue
-        End Sub
-        Public ReadOnly Property OldValue As T
-        Public ReadOnly Property NewValue As T
-    End Class
-
     ' Show puts the window in the (invisible) plug-in's popup layer: it gets its Loaded; setting
-    ' DialogResult or Close takes it away and raises Closing, then Closed.
+    ' DialogResult or Close takes it away and raises Closed.
     Public Class ChildWindow
         Inherits ContentControl
         Private Shared ReadOnly _open As New List(Of ChildWindow)
         Private _dialogResult As Boolean?
 
         Public Property Title As Object
-        Public Property HasCloseButton As Boolean = True
-        Public Event Closing As EventHandler(Of CancelEventArgs)
         Public Event Closed As EventHandler
 
         ' The windows shown and not closed, oldest first.
@@ -57,9 +41,6 @@ Namespace System.Windows.Controls
 
         Public Sub Close()
             If Not _open.Contains(Me) Then Return
-            Dim e As New CancelEventArgs
-            RaiseEvent Closing(Me, e)
-            If e.Cancel Then Return
             _open.Remove(Me)
             UnloadTree()
             RaiseEvent Closed(Me, EventArgs.Empty)
@@ -73,15 +54,11 @@ Namespace System.Windows.Controls
     Public Class TabItem
         Inherits ContentControl
         Public Property Header As Object
-        Public Property IsSelected As Boolean
     End Class
 
     Public Class DataGrid
         Inherits Control
         Public Property ItemsSource As IEnumerable
-        Public Property SelectedItem As Object
-        Public Property IsReadOnly As Boolean
-        Public Property AutoGenerateColumns As Boolean = True
     End Class
 
     Public Class GridSplitter
@@ -91,37 +68,17 @@ Namespace System.Windows.Controls
     Public Class BusyIndicator
         Inherits ContentControl
         Public Property IsBusy As Boolean
-        Public Property BusyContent As Object
     End Class
 
     Public Class NumericUpDown
         Inherits Control
-        Private _value As Double
-        Public Property Minimum As Double
-        Public Property Maximum As Double = 100
-        Public Property Increment As Double = 1
-        Public Property DecimalPlaces As Integer
-        Public Event ValueChanged As RoutedPropertyChangedEventHandler(Of Double)
-
         Public Property Value As Double
-            Get
-                Return _value
-            End Get
-            Set(value As Double)
-                value = Math.Max(Minimum, Math.Min(Maximum, value))
-                If value = _value Then Return
-                Dim old = _value
-                _value = value
-                RaiseEvent ValueChanged(Me, New RoutedPropertyChangedEventArgs(Of Double)(old, value))
-            End Set
-        End Property
     End Class
 
     Public Class DomainUpDown
         Inherits Control
         Public ReadOnly Property Items As New ObservableCollection(Of Object)
         Public Property CurrentIndex As Integer = -1
-        Public Property IsCyclic As Boolean
 
         Public Property Value As Object
             Get
@@ -162,24 +119,17 @@ Namespace System.Windows.Controls
     Public Class MenuItem
         Inherits ItemsControl
         Public Property Header As Object
-        Public Property Icon As Object
-        Public Property Command As ICommand
-        Public Property CommandParameter As Object
         Public Event Click As RoutedEventHandler
 
         Public Sub RaiseClick()
             If Not IsEnabled Then Return
             RaiseEvent Click(Me, New RoutedEventArgs With {.OriginalSource = Me})
-            If Command IsNot Nothing AndAlso Command.CanExecute(CommandParameter) Then Command.Execute(CommandParameter)
         End Sub
     End Class
 
     Public NotInheritable Class ScrollViewerExtensions
         Public Shared Sub ScrollToBottom(viewer As ScrollViewer)
             viewer.ScrollToVerticalOffset(viewer.ScrollableHeight)
-        End Sub
-        Public Shared Sub ScrollToTop(viewer As ScrollViewer)
-            viewer.ScrollToVerticalOffset(0)
         End Sub
     End Class
 

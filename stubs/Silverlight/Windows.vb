@@ -12,7 +12,6 @@ Namespace System.Windows
     Public Delegate Sub SizeChangedEventHandler(sender As Object, e As SizeChangedEventArgs)
     Public Delegate Sub StartupEventHandler(sender As Object, e As StartupEventArgs)
     Public Delegate Sub PropertyChangedCallback(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
-    Public Delegate Sub DependencyPropertyChangedEventHandler(sender As Object, e As DependencyPropertyChangedEventArgs)
 
     Public Class RoutedEventArgs
         Inherits EventArgs
@@ -86,10 +85,6 @@ Namespace System.Windows
         Friend ReadOnly OwnerType As Type
         Friend ReadOnly Metadata As PropertyMetadata
 
-        Public Shared Function Register(name As String, propertyType As Type, ownerType As Type, typeMetadata As PropertyMetadata) As DependencyProperty
-            Return New DependencyProperty(name, propertyType, ownerType, typeMetadata)
-        End Function
-
         Public Shared Function RegisterAttached(name As String, propertyType As Type, ownerType As Type, defaultMetadata As PropertyMetadata) As DependencyProperty
             Return New DependencyProperty(name, propertyType, ownerType, defaultMetadata)
         End Function
@@ -121,19 +116,11 @@ Namespace System.Windows
             End If
         End Sub
 
-        Public Sub ClearValue(dp As DependencyProperty)
-            _values.Remove(dp)
-        End Sub
-
         Public ReadOnly Property Dispatcher As Dispatcher
             Get
                 Return Deployment.Current.Dispatcher
             End Get
         End Property
-
-        Public Function CheckAccess() As Boolean
-            Return True
-        End Function
     End Class
 
     Public NotInheritable Class Deployment
@@ -282,13 +269,6 @@ Namespace System.Windows
 
     Public NotInheritable Class Style
         Inherits DependencyObject
-        Public Sub New()
-        End Sub
-        Public Sub New(targetType As Type)
-            Me.TargetType = targetType
-        End Sub
-        Public Property TargetType As Type
-        Public Property BasedOn As Style
         Public ReadOnly Property Setters As New SetterBaseCollection
     End Class
 
@@ -318,19 +298,6 @@ Namespace System.Windows
         Public Property Height As Double
     End Structure
 
-    Public Structure Rect
-        Public Sub New(x As Double, y As Double, width As Double, height As Double)
-            Me.X = x
-            Me.Y = y
-            Me.Width = width
-            Me.Height = height
-        End Sub
-        Public Property X As Double
-        Public Property Y As Double
-        Public Property Width As Double
-        Public Property Height As Double
-    End Structure
-
     Public Structure Thickness
         Public Sub New(uniformLength As Double)
             Me.New(uniformLength, uniformLength, uniformLength, uniformLength)
@@ -345,19 +312,6 @@ Namespace System.Windows
         Public Property Top As Double
         Public Property Right As Double
         Public Property Bottom As Double
-    End Structure
-
-    Public Structure CornerRadius
-        Public Sub New(uniformRadius As Double)
-            TopLeft = uniformRadius
-            TopRight = uniformRadius
-            BottomRight = uniformRadius
-            BottomLeft = uniformRadius
-        End Sub
-        Public Property TopLeft As Double
-        Public Property TopRight As Double
-        Public Property BottomRight As Double
-        Public Property BottomLeft As Double
     End Structure
 
     Public Enum GridUnitType
@@ -376,16 +330,6 @@ Namespace System.Windows
         End Sub
         Public ReadOnly Property Value As Double
         Public ReadOnly Property GridUnitType As GridUnitType
-        Public ReadOnly Property IsStar As Boolean
-            Get
-                Return GridUnitType = GridUnitType.Star
-            End Get
-        End Property
-        Public ReadOnly Property IsAuto As Boolean
-            Get
-                Return GridUnitType = GridUnitType.Auto
-            End Get
-        End Property
         Public Shared ReadOnly Property Auto As GridLength
             Get
                 Return New GridLength(1, GridUnitType.Auto)
@@ -396,15 +340,8 @@ Namespace System.Windows
     Public Structure Duration
         Public Sub New(timeSpan As TimeSpan)
             Me.TimeSpan = timeSpan
-            HasTimeSpan = True
         End Sub
         Public ReadOnly Property TimeSpan As TimeSpan
-        Public ReadOnly Property HasTimeSpan As Boolean
-        Public Shared ReadOnly Property Automatic As Duration
-            Get
-                Return New Duration
-            End Get
-        End Property
         Public Shared Widening Operator CType(timeSpan As TimeSpan) As Duration
             Return New Duration(timeSpan)
         End Operator
@@ -434,11 +371,6 @@ Namespace System.Windows
         Left
         Right
         Justify
-    End Enum
-
-    Public Enum TextWrapping
-        Wrap = 1
-        NoWrap
     End Enum
 
     Public Structure FontWeight
@@ -510,16 +442,13 @@ Namespace System.Windows
 
         Public Property Visibility As Visibility
         Public Property Opacity As Double = 1
-        Public Property IsHitTestVisible As Boolean = True
         Public Property RenderTransform As Transform
-        Public Property Projection As Projection
 
         Public Event KeyDown As KeyEventHandler
         Public Event KeyUp As KeyEventHandler
         Public Event MouseLeftButtonDown As MouseButtonEventHandler
         Public Event MouseLeftButtonUp As MouseButtonEventHandler
         Public Event MouseRightButtonDown As MouseButtonEventHandler
-        Public Event MouseRightButtonUp As MouseButtonEventHandler
         Public Event MouseMove As MouseEventHandler
         Public Event MouseEnter As MouseEventHandler
         Public Event MouseLeave As MouseEventHandler
@@ -702,10 +631,6 @@ Namespace System.Windows
         Public Property Margin As Thickness
         Public Property HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Stretch
         Public Property VerticalAlignment As VerticalAlignment = VerticalAlignment.Stretch
-        Public Property MinWidth As Double
-        Public Property MinHeight As Double
-        Public Property MaxWidth As Double = Double.PositiveInfinity
-        Public Property MaxHeight As Double = Double.PositiveInfinity
 
         Public Event Loaded As RoutedEventHandler
         Public Event SizeChanged As SizeChangedEventHandler
@@ -795,30 +720,6 @@ Namespace System.Windows
         End Function
     End Class
 
-    Public Enum MessageBoxButton
-        OK
-        OKCancel
-    End Enum
-
-    Public Enum MessageBoxResult
-        None = 0
-        OK = 1
-        Cancel = 2
-        Yes = 6
-        No = 7
-    End Enum
-
-    ' No window is shown: the answer is Answer (OK unless the host sets another).
-    Public NotInheritable Class MessageBox
-        Public Shared Property Answer As MessageBoxResult = MessageBoxResult.OK
-        Public Shared Function Show(messageBoxText As String) As MessageBoxResult
-            Return Answer
-        End Function
-        Public Shared Function Show(messageBoxText As String, caption As String, button As MessageBoxButton) As MessageBoxResult
-            Return Answer
-        End Function
-    End Class
-
     ' A clipboard kept in memory.
     Public NotInheritable Class Clipboard
         Private Shared _text As String = String.Empty
@@ -828,9 +729,6 @@ Namespace System.Windows
         Public Shared Function GetText() As String
             Return _text
         End Function
-        Public Shared Function ContainsText() As Boolean
-            Return _text <> String.Empty
-        End Function
     End Class
 
 End Namespace
@@ -839,10 +737,8 @@ Namespace System.Windows.Resources
     Public Class StreamResourceInfo
         Public Sub New(stream As IO.Stream, contentType As String)
             Me.Stream = stream
-            Me.ContentType = contentType
         End Sub
         Public ReadOnly Property Stream As IO.Stream
-        Public ReadOnly Property ContentType As String
     End Class
 End Namespace
 
