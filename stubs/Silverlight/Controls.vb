@@ -1,10 +1,6 @@
 ' Stands in for the Silverlight runtime (System.Windows.Controls): controls as plain objects that
 ' keep their values, children and items; events are raised by the Raise... methods or by the
 ' property changes that raise them in Silverlight. No drawing, no layout.
-Imports System.Collections.ObjectModel
-Imports System.Windows.Controls.Primitives
-Imports System.Windows.Input
-Imports System.Windows.Media
 
 Namespace System.Windows.Controls
 

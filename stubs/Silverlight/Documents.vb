@@ -1,11 +1,6 @@
 ' Stands in for the Silverlight runtime (System.Windows.Documents and the RichTextBox): a plain
 ' document of blocks and inlines. Positions count symbols as Silverlight does: an element's start
 ' and end take one each, a character one, an embedded element one. No XAML reading, no layout.
-Imports System.Collections.ObjectModel
-Imports System.Text
-Imports System.Windows.Controls
-Imports System.Windows.Input
-Imports System.Windows.Media
 
 Namespace System.Windows.Documents
 

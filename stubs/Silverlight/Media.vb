@@ -1,7 +1,6 @@
 ' Stands in for the Silverlight runtime (System.Windows.Media and below, System.Windows.Shapes):
 ' brushes, colours, transforms and animations as plain objects; nothing is drawn, and a storyboard
 ' completes at once when it begins.
-Imports System.Collections.ObjectModel
 
 Namespace System.Windows.Media
 

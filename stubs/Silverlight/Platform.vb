@@ -2,7 +2,6 @@
 ' (System.Windows.Threading), the page around the plug-in (System.Windows.Browser) and the
 ' application's settings store (System.IO.IsolatedStorage). There is no browser and no script
 ' engine: the host fills in the page's query string and answers script calls through ScriptHost.
-Imports System.Reflection
 
 Namespace System.Windows.Threading
 

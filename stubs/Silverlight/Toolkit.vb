@@ -1,8 +1,6 @@
 ' Stands in for the Silverlight SDK and Silverlight Toolkit controls (ChildWindow, TabControl,
 ' DataGrid, GridSplitter, NumericUpDown, DomainUpDown, BusyIndicator, ContextMenu, MenuItem,
 ' ScrollViewerExtensions): plain objects that keep their values; no drawing.
-Imports System.Collections.ObjectModel
-Imports System.Windows.Controls.Primitives
 
 Namespace System.Windows.Controls
 

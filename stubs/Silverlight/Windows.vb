@@ -1,10 +1,5 @@
 ' Stands in for the Silverlight runtime (System.Windows): plain objects whose properties keep their
 ' values and whose events can be raised; no drawing, no layout, no XAML reading.
-Imports System.Collections.ObjectModel
-Imports System.Windows.Controls
-Imports System.Windows.Input
-Imports System.Windows.Media
-Imports System.Windows.Threading
 
 Namespace System.Windows
 
