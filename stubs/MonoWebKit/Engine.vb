@@ -44,6 +44,12 @@ Public Class Engine
         End Get
     End Property
 
+    ' Mono's WebBrowser reloads when it is shown or hidden, to repaint, and forgets its document until
+    ' the load finishes: the page stays as it is and its load finishes again.
+    Public Sub Reload(options As ReloadOption)
+        If Page IsNot Nothing Then RaiseEvent LoadFinished(Me, New LoadFinishedEventArgs(Page.Url))
+    End Sub
+
     Public Sub Go(url As String)
         Dim started As New LoadStartedEventArgs(url, "")
         RaiseEvent LoadStarted(Me, started)

@@ -1,17 +1,15 @@
 ' C1 (start) and C17 (settings kept): the program's own start, My.Application, which creates frmMain,
-' run on a thread of its own until the test closes the window.
+' run on the tests' window thread until the test closes the window.
 Public Class StartTests
 
     Shared Sub New()
-        ' No server here: requests fail at once on a closed local port. Settings go to a folder of the test's own.
-        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:9")
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", IO.Path.Combine(IO.Path.GetTempPath(), "Cynevex.Tests-" & Process.GetCurrentProcess().Id))
+        Harness.Init()
     End Sub
 
     ' Starts the program as mono Cynevex.exe does, calls check with its main window once it is shown, then closes it.
     Private Shared Sub RunProgram(check As Action(Of frmMain))
         Dim failure As Exception = Nothing
-        Dim t As New Threading.Thread(
+        Dim t = OnUI(
             Sub()
                 Dim timer As New Timer With {.Interval = 200}
                 AddHandler timer.Tick,
@@ -29,9 +27,7 @@ Public Class StartTests
                 timer.Start()
                 Global.Cynevex.My.MyProject.Application.Run({})
             End Sub)
-        t.SetApartmentState(Threading.ApartmentState.STA)
-        t.Start()
-        Assert.True(t.Join(TimeSpan.FromSeconds(60)), "the window did not close")
+        Assert.True(t.Wait(TimeSpan.FromSeconds(60)), "the window did not close")
         If failure IsNot Nothing Then Throw New Exception("check failed", failure)
     End Sub
 
@@ -50,8 +46,21 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub Start_FindsTheLiveServer_AndOpensTheStartRoom()
+        For Each c In {"home|^file://.*/Cynevex-fr\.html\?oo=1&autostart=False&", "oo|^file://.*/Cynevex-fr\.html\?oo=1&autostart=True&",
+                       "salon1|^http://site2\.example/salon1/index\.php\?lng=fr&start=salon1&"}.Select(Function(x) x.Split("|"c))
+            Settings.StartRoom = c(0)
+            RunProgram(Sub(frm) Assert.Matches(c(1), frm.Browser.Url.AbsoluteUri))
+        Next
+        Settings.StartRoom = "home"
+    End Sub
+
+    <Fact>
     Public Sub SizeAndPlaceChanged_AreReadBackAtNextStart()
         Dim size As New Size(1000, 700), place As New Point(40, 30)
+        ' (Mono's Reload in the same process gives "" for the strings never set)
+        Settings.Language = "fr"
+        Settings.StartRoom = "home"
         RunProgram(
             Sub(frm)
                 frm.Size = size
