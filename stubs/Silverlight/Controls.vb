@@ -62,14 +62,12 @@ Namespace System.Windows.Controls
                 Return _content
             End Get
             Set(value As Object)
-                Disown(_content)
-                _content = value
-                Adopt(value)
+                SetChild(_content, value)
             End Set
         End Property
 
         Friend Overrides Function ChildElements() As IEnumerable(Of UIElement)
-            Return If(TypeOf _content Is UIElement, {DirectCast(_content, UIElement)}, Array.Empty(Of UIElement)())
+            Return OneChild(_content)
         End Function
     End Class
 
@@ -82,28 +80,27 @@ Namespace System.Windows.Controls
                 Return _content
             End Get
             Set(value As UIElement)
-                Disown(_content)
-                _content = value
-                Adopt(value)
+                SetChild(_content, value)
             End Set
         End Property
 
         Friend Overrides Function ChildElements() As IEnumerable(Of UIElement)
-            Return If(_content Is Nothing, Array.Empty(Of UIElement)(), {_content})
+            Return OneChild(_content)
         End Function
     End Class
 
-    Public NotInheritable Class UIElementCollection
-        Inherits Collection(Of UIElement)
+    ' Items that are elements get their parent link: panel children, list items.
+    Public MustInherit Class ParentedCollection(Of T)
+        Inherits Collection(Of T)
         Private ReadOnly _owner As UIElement
         Friend Sub New(owner As UIElement)
             _owner = owner
         End Sub
-        Protected Overrides Sub InsertItem(index As Integer, item As UIElement)
+        Protected Overrides Sub InsertItem(index As Integer, item As T)
             _owner.Adopt(item)
             MyBase.InsertItem(index, item)
         End Sub
-        Protected Overrides Sub SetItem(index As Integer, item As UIElement)
+        Protected Overrides Sub SetItem(index As Integer, item As T)
             _owner.Disown(Me(index))
             _owner.Adopt(item)
             MyBase.SetItem(index, item)
@@ -113,10 +110,17 @@ Namespace System.Windows.Controls
             MyBase.RemoveItem(index)
         End Sub
         Protected Overrides Sub ClearItems()
-            For Each el In Me
-                _owner.Disown(el)
+            For Each it In Me
+                _owner.Disown(it)
             Next
             MyBase.ClearItems()
+        End Sub
+    End Class
+
+    Public NotInheritable Class UIElementCollection
+        Inherits ParentedCollection(Of UIElement)
+        Friend Sub New(owner As UIElement)
+            MyBase.New(owner)
         End Sub
     End Class
 
@@ -193,14 +197,12 @@ Namespace System.Windows.Controls
                 Return _child
             End Get
             Set(value As UIElement)
-                Disown(_child)
-                _child = value
-                Adopt(value)
+                SetChild(_child, value)
             End Set
         End Property
 
         Friend Overrides Function ChildElements() As IEnumerable(Of UIElement)
-            Return If(_child Is Nothing, Array.Empty(Of UIElement)(), {_child})
+            Return OneChild(_child)
         End Function
     End Class
 
@@ -214,14 +216,12 @@ Namespace System.Windows.Controls
                 Return _child
             End Get
             Set(value As UIElement)
-                Disown(_child)
-                _child = value
-                Adopt(value)
+                SetChild(_child, value)
             End Set
         End Property
 
         Friend Overrides Function ChildElements() As IEnumerable(Of UIElement)
-            Return If(_child Is Nothing, Array.Empty(Of UIElement)(), {_child})
+            Return OneChild(_child)
         End Function
     End Class
 
@@ -256,8 +256,7 @@ Namespace System.Windows.Controls
                 value = If(value, String.Empty)
                 If value = _text Then Return
                 _text = value
-                SelectionStart = Math.Min(SelectionStart, _text.Length)
-                SelectionLength = Math.Min(SelectionLength, _text.Length - SelectionStart)
+                [Select](SelectionStart, SelectionLength)
                 RaiseEvent TextChanged(Me, New TextChangedEventArgs With {.OriginalSource = Me})
             End Set
         End Property
@@ -303,31 +302,10 @@ Namespace System.Windows.Controls
         Inherits ToggleButton
     End Class
 
-    ' Items that are elements get their parent link, like panel children.
     Public NotInheritable Class ItemCollection
-        Inherits Collection(Of Object)
-        Private ReadOnly _owner As UIElement
+        Inherits ParentedCollection(Of Object)
         Friend Sub New(owner As UIElement)
-            _owner = owner
-        End Sub
-        Protected Overrides Sub InsertItem(index As Integer, item As Object)
-            _owner.Adopt(item)
-            MyBase.InsertItem(index, item)
-        End Sub
-        Protected Overrides Sub SetItem(index As Integer, item As Object)
-            _owner.Disown(Me(index))
-            _owner.Adopt(item)
-            MyBase.SetItem(index, item)
-        End Sub
-        Protected Overrides Sub RemoveItem(index As Integer)
-            _owner.Disown(Me(index))
-            MyBase.RemoveItem(index)
-        End Sub
-        Protected Overrides Sub ClearItems()
-            For Each it In Me
-                _owner.Disown(it)
-            Next
-            MyBase.ClearItems()
+            MyBase.New(owner)
         End Sub
     End Class
 

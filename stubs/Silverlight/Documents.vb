@@ -140,38 +140,37 @@ Namespace System.Windows.Documents
         End Sub
     End Class
 
-    Public NotInheritable Class InlineCollection
-        Inherits Collection(Of Inline)
-        Private ReadOnly _owner As TextElement
-        Friend Sub New(owner As TextElement)
+    ' Elements put in the collection get its owner.
+    Public MustInherit Class TextElementCollection(Of T As TextElement)
+        Inherits Collection(Of T)
+        Private ReadOnly _owner As Object
+        Friend Sub New(owner As Object)
             _owner = owner
         End Sub
-        Public Overloads Sub Add(text As String)
-            Add(New Run With {.Text = text})
-        End Sub
-        Protected Overrides Sub InsertItem(index As Integer, item As Inline)
+        Protected Overrides Sub InsertItem(index As Integer, item As T)
             item.Owner = _owner
             MyBase.InsertItem(index, item)
         End Sub
-        Protected Overrides Sub SetItem(index As Integer, item As Inline)
+        Protected Overrides Sub SetItem(index As Integer, item As T)
             item.Owner = _owner
             MyBase.SetItem(index, item)
         End Sub
     End Class
 
+    Public NotInheritable Class InlineCollection
+        Inherits TextElementCollection(Of Inline)
+        Friend Sub New(owner As TextElement)
+            MyBase.New(owner)
+        End Sub
+        Public Overloads Sub Add(text As String)
+            Add(New Run With {.Text = text})
+        End Sub
+    End Class
+
     Public NotInheritable Class BlockCollection
-        Inherits Collection(Of Block)
-        Private ReadOnly _owner As Object
+        Inherits TextElementCollection(Of Block)
         Friend Sub New(owner As Object)
-            _owner = owner
-        End Sub
-        Protected Overrides Sub InsertItem(index As Integer, item As Block)
-            item.Owner = _owner
-            MyBase.InsertItem(index, item)
-        End Sub
-        Protected Overrides Sub SetItem(index As Integer, item As Block)
-            item.Owner = _owner
-            MyBase.SetItem(index, item)
+            MyBase.New(owner)
         End Sub
     End Class
 
@@ -185,6 +184,17 @@ Namespace System.Windows.Documents
 
         Friend Function Length(root As Object) As Integer
             Return TopLevel(root).Sum(Function(e) e.SymbolCount())
+        End Function
+
+        ' The index in kids (which start at start) where an element inserted at offset goes.
+        Friend Function IndexAt(kids As IEnumerable(Of TextElement), start As Integer, offset As Integer) As Integer
+            Dim s = start, at = 0
+            For Each k In kids
+                If s + k.SymbolCount() > offset Then Exit For
+                s += k.SymbolCount()
+                at += 1
+            Next
+            Return at
         End Function
 
         ' The innermost element whose content holds the offset.
@@ -331,22 +341,12 @@ Namespace System.Windows.Documents
                 If rest <> String.Empty Then list.Insert(at + 1, New Run With {.Text = rest})
             ElseIf inline IsNot Nothing AndAlso (TypeOf parent Is Paragraph OrElse TypeOf parent Is Span) Then
                 Dim list = DirectCast(DirectCast(parent, TextElement).Kids(), InlineCollection)
-                Dim s = DirectCast(parent, TextElement).StartOffset() + 1, at = 0
-                While at < list.Count AndAlso s + list(at).SymbolCount() <= _start
-                    s += list(at).SymbolCount()
-                    at += 1
-                End While
-                list.Insert(at, inline)
+                list.Insert(TextTree.IndexAt(list, DirectCast(parent, TextElement).StartOffset() + 1, _start), inline)
             ElseIf inline IsNot Nothing Then
                 If _box.Blocks.Count = 0 OrElse Not TypeOf _box.Blocks.Last() Is Paragraph Then _box.Blocks.Add(New Paragraph)
                 DirectCast(_box.Blocks.Last(), Paragraph).Inlines.Add(inline)
             Else
-                Dim s = 0, at = 0
-                While at < _box.Blocks.Count AndAlso s + _box.Blocks(at).SymbolCount() <= _start
-                    s += _box.Blocks(at).SymbolCount()
-                    at += 1
-                End While
-                _box.Blocks.Insert(at, DirectCast(element, Block))
+                _box.Blocks.Insert(TextTree.IndexAt(_box.Blocks, 0, _start), DirectCast(element, Block))
             End If
             _start = element.ElementEnd.Offset
             _end = _start

@@ -180,12 +180,8 @@ Namespace System.Windows
             Return e
         End Function
 
-        ' No XAML is read: a component is left as its code builds it, unless the host or the
-        ' application has set ComponentBuilder, which gets the component and its address.
-        Public Shared Property ComponentBuilder As Action(Of Object, Uri)
-
+        ' No XAML is read: a component is left as its code builds it.
         Public Shared Sub LoadComponent(component As Object, resourceLocator As Uri)
-            If ComponentBuilder IsNot Nothing Then ComponentBuilder.Invoke(component, resourceLocator)
         End Sub
 
         ' The application package's files are the files in the program's folder: "content/a.txt"
@@ -593,6 +589,18 @@ Namespace System.Windows
             If IsLoadedInTree Then el.LoadTree()
         End Sub
 
+        ' A one-child slot (content, child) takes value in place of the element it held.
+        Friend Sub SetChild(Of T)(ByRef slot As T, value As T)
+            Disown(slot)
+            slot = value
+            Adopt(value)
+        End Sub
+
+        Friend Shared Function OneChild(child As Object) As IEnumerable(Of UIElement)
+            Dim el = TryCast(child, UIElement)
+            Return If(el Is Nothing, Array.Empty(Of UIElement)(), {el})
+        End Function
+
         Friend Sub Disown(child As Object)
             Dim el = TryCast(child, UIElement)
             If el IsNot Nothing AndAlso el.ParentElement Is Me Then
@@ -699,17 +707,12 @@ Namespace System.Windows
             While queue.Count > 0
                 Dim el = queue.Dequeue()
                 Dim fe = TryCast(el, FrameworkElement)
-                If fe IsNot Nothing Then
-                    If fe.Name = name Then Return fe
-                    If el Is Me OrElse Not TypeOf el Is UserControl Then
-                        If fe.Resources.Contains(name) Then Return fe.Resources(name)
-                    End If
-                End If
-                If el Is Me OrElse Not TypeOf el Is UserControl Then
-                    For Each c In el.ChildElements()
-                        queue.Enqueue(c)
-                    Next
-                End If
+                If fe IsNot Nothing AndAlso fe.Name = name Then Return fe
+                If el IsNot Me AndAlso TypeOf el Is UserControl Then Continue While
+                If fe IsNot Nothing AndAlso fe.Resources.Contains(name) Then Return fe.Resources(name)
+                For Each c In el.ChildElements()
+                    queue.Enqueue(c)
+                Next
             End While
             Return Nothing
         End Function
