@@ -5,9 +5,10 @@
 Module GameServer
     Dim Settings As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Dim Definitions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    ' The program's folder: settings, definitions, room page and installer lie there.
+    ReadOnly Dir As String = AppDomain.CurrentDomain.BaseDirectory
 
     Sub Main(args As String())
-        Dim Dir = AppDomain.CurrentDomain.BaseDirectory
         For Each Line In File.ReadAllLines(Path.Combine(Dir, "settings.txt")).Concat(args)
             If Line Like "#*" OrElse Not Line.Contains("=") Then Continue For
             Settings(Line.Substring(0, Line.IndexOf("=")).Trim) = Line.Substring(Line.IndexOf("=") + 1).Trim
@@ -69,7 +70,6 @@ Module GameServer
     End Class
 
     Function Answer(Url As Uri) As Reply
-        Dim Dir = AppDomain.CurrentDomain.BaseDirectory
         Dim Host = Url.Host
         Dim UrlPath = Url.AbsolutePath
         ' Dictionary site: Querydef_<lng>.php?mot=<word> gives the definition, then a line break and a comment.
