@@ -310,8 +310,8 @@ Public Class frmMain
             If Not SoundOn Then
                 If SendToClient Then SoundOn = True
             End If
-            If SendToClient Then OOExec("SetVol", Value)
         End If
+        If SendToClient Then OOExec("SetVol", Value)
     End Sub
 
     Private Sub SetSoundAndControls(Value As Integer, SendToClient As Boolean)
@@ -378,7 +378,7 @@ Public Class frmMain
 
     Private Sub PlayerCount_DownloadStringCompleted(sender As Object, e As System.Net.DownloadStringCompletedEventArgs) Handles PlayerCountClient.DownloadStringCompleted
         Try
-            If e.Error Is Nothing OrElse e.Result <> "0" Then
+            If e.Error Is Nothing AndAlso e.Result <> "0" Then
                 PrevPlayerCount = New Regex("[^\d,]").Replace(e.Result, "")
                 OOExec("UpdatePlayerCount", PrevPlayerCount)
             End If

@@ -70,6 +70,7 @@ Public Class JobTests
         Assert.True(Settings.SoundOn)
         Assert.Equal("SetVol¤40", App.Sent(Sub(f) Scroll(f.trbSound, 40)))
         Assert.Equal(40, Settings.Volume)
+        Assert.Equal("SetVol¤0", App.Sent(Sub(f) f.splitSound.DropDownItems(10).PerformClick()))
         App.Do(
             Sub(f)
                 f.SetSoundFromClient(-30)
