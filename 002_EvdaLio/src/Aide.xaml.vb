@@ -94,7 +94,7 @@ Partial Public NotInheritable Class Aide
         Dim pos As Integer = 0
         Dim mailRegex As New Regex("([^<.]*)@([^<]*)")
         Dim regexLink As New Regex("([^<]*)(http(s)?://([^>]*))")
-        Dim DicoRegex As New Regex(""";aide1[^""]*"";")
+        Dim DicoRegex As New Regex(""";aide1(@?)([^""]*)"";")
         For Each m As Match In DicoRegex.Matches(xml)
             Dim p As Integer = m.Index
             Dim str As String = String.Empty
@@ -107,7 +107,7 @@ Partial Public NotInheritable Class Aide
                 Me.Dispatcher.BeginInvoke(Sub() HtmlPage.Document.GetElementById(EncryptedResources.LoadString(-2087659700)).SetAttribute(EncryptedResources.LoadString(-2087659690), EncryptedResources.LoadString(-2087659680) & pageName.Replace(" "c, "_"c)))
             ElseIf part Like "[a-z0-9][ tehno;]*" Then
                 str = ";DCover;"
-            ElseIf part = "B" Then
+            ElseIf part = "b" Then
                 If prv Then
                     str = ";p;"
                 Else
@@ -160,7 +160,7 @@ Partial Public NotInheritable Class Aide
         DicoRegex = Nothing
         ' Text after the last match is kept as it is.
         retour.Append(xml.Substring(pos))
-        retour.Append("~/Paragraph>")
+        retour.Append("</Paragraph>")
         Return retour.ToString
     End Function
 

@@ -21,10 +21,10 @@ Partial Public NotInheritable Class App
 		Dim params As IDictionary(Of String, String) = HtmlPage.Document.QueryString
 		HasQueryOverrides = params.ContainsKey("o")
 		If HasQueryOverrides Then
-			' g is a percentage: g=150 gives a ScaleFactor of 1.5. Both options are read only when
-			' o is present.
+			' g is a percentage: g=150 gives a ScaleFactor of 1.5, and no g gives 1. Both options are
+			' read only when o is present.
 			ShowHints = CBool(params("o"))
-			ScaleFactor = CDbl(params("g")) / 100.0
+			ScaleFactor = If(params.ContainsKey("g"), CDbl(params("g")) / 100.0, 1.0)
 		End If
 
 		params = Nothing

@@ -88,10 +88,11 @@ Public NotInheritable Class AppSettings
     End Sub
 
     Public Shared Sub RemoveSetting(ByVal key As String)
-        ' Errors from storage are ignored.
+        ' When storage is unavailable, the session's fallback entry is removed instead.
         Try
             IsolatedStorageSettings.ApplicationSettings.Remove(key)
         Catch ex As Exception
+            _fallbackSettings.Remove(key)
         End Try
     End Sub
 End Class

@@ -314,7 +314,8 @@ Partial Public NotInheritable Class Grille
         For l As Integer = 0 To 12 Step 6
             For c As Integer = 0 To 12 Step 6
                 If (l = 6) Xor (c = 6) Then
-                    Cells(l, c) = Nothing
+                    ' Only the label's mark is cleared: after a fade the square may hold a tile.
+                    If Cells(l, c) = EncryptedResources.LoadString(-2087661306) Then Cells(l, c) = Nothing
                     Me.Grille.Children.Remove(Me.FindViewbox(l, c))
                 End If
             Next
@@ -1037,6 +1038,7 @@ Partial Public NotInheritable Class Grille
     Private Sub OnEndTimerTick(ByVal sender As Object, ByVal e As EventArgs)
         Dim timer As DispatcherTimer = sender
         RemoveHandler timer.Tick, AddressOf Me.OnEndTimerTick
+        timer.Stop()
         timer = Nothing
     End Sub
 

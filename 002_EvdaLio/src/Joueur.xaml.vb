@@ -316,7 +316,7 @@ Partial Public NotInheritable Class Joueur
             With RobotCheckBox
                 RemoveHandler .Checked, AddressOf chkRobot_Checked
                 .IsChecked = True
-
+                AddHandler .Checked, AddressOf chkRobot_Checked
             End With
         Else
             SetActive(False)

@@ -158,7 +158,7 @@ Public NotInheritable Class Lobby
             Case "ShowHelp"
                 AddHelpPanel("gid32")
             Case "CheckWord"
-                UiHelpers.EvaluateScript("window.external.CheckWord(" & If(Bank.Contains(args(1)), "true", "false") & "))")
+                UiHelpers.EvaluateScript("window.external.CheckWord(" & If(Bank.Contains(args(1)), "true", "false") & ")")
         End Select
     End Sub
 End Class

@@ -25,6 +25,7 @@ Partial Public NotInheritable Class Options
 
         ' DataContext de la fenetre
         Me.DataContext = Me
+        _Partie = Partie
 
         ' Interface utilisateur
         ' Initialisation des composants
@@ -55,10 +56,9 @@ Partial Public NotInheritable Class Options
 
                     ' Affiche l'onglet 'General' grise l'onglet 'Partie'
                     oTabCtrl.SelectedItem = GeneralTab
-                    ' The general tab is selected before the TabControl is disabled, so it is the
-                    ' tab left showing. Disabling the TabControl stops tab switching and greys the
-                    ' content of every tab, not only the game tab.
-                    oTabCtrl.IsEnabled = False
+                    ' The general tab is selected before the game tab is disabled, so it is the
+                    ' tab left showing; only the game tab is greyed.
+                    GameTab.IsEnabled = False
 
                 End If
 
@@ -74,8 +74,7 @@ Partial Public NotInheritable Class Options
     ''' </summary>
     ''' <returns>True si c'est la fenetre d'options de partie</returns>
     Public Function GetCanSelectTabs() As Boolean
-        ' _Partie starts at True and only SetCanSelectTabs changes it. The constructor's Partie
-        ' argument does not set it.
+        ' The constructor's Partie argument sets _Partie; SetCanSelectTabs changes it later.
         Return _Partie
     End Function
 
@@ -144,7 +143,7 @@ Partial Public NotInheritable Class Options
             oControl = CType(oItem.Content, IVisibilityTarget)
 
             ' Si le controle dispose de la méthode
-            If (oControl.saveOption()) Then
+            If (oControl IsNot Nothing) Then
 
                 ' Appel de la méthode
                 oControl.saveOption()

@@ -108,7 +108,7 @@ Implements IVisibilityTarget, INotifyPropertyChanged
         End Get
         Set(ByVal value As String)
             _nom = value
-            NotifyPropertyChanged("Nom")
+            NotifyPropertyChanged("PlayerName")
         End Set
     End Property
     Private _score As Integer
@@ -151,7 +151,7 @@ Implements IVisibilityTarget, INotifyPropertyChanged
         Set(ByVal value As Boolean)
             _vidage = value
             NotifyPropertyChanged("Vidage")
-            NotifyPropertyChanged("OptEnabled")
+            NotifyPropertyChanged("NoVidageFirstEnabled")
         End Set
     End Property
     Private _novidagefirst As Object

@@ -309,7 +309,7 @@ Partial Public Class Piece
             ' A broken vertical run with no horizontal word leaves nothing to offer.
             If isBroken AndAlso L1 <= 1 Then Return
             C1 = wordBuilder.Length
-            If C1 > 1 Then
+            If C1 > 1 AndAlso Not isBroken Then
                 ' The longer word goes first. On a tie the horizontal word stays at index 0.
                 AddDefinitionItem(MyMenu, wordBuilder.ToString, If(C1 > L1, 0, 1))
             ElseIf L1 = 1 Then

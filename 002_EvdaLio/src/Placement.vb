@@ -923,7 +923,7 @@ Public NotInheritable Class Placement
                         points = 0
                         Exit Do
                     End If
-                    col -= 1
+                    col -= direction
                     Exit Do
                 End If
                 For r As Integer = below To last
@@ -993,14 +993,14 @@ Public NotInheritable Class Placement
                         For r As Integer = first To last
                             sb.Append(LetterAt(r, col))
                         Next
-                        Dim cross As New Placement(sb.ToString, first, col, False)
+                        Dim cross As New Placement(sb.ToString, If(IsHorizontal, first, col), If(IsHorizontal, col, first), Not IsHorizontal)
                         With cross
                             .RemainingRack = RemainingRack
                             .TilesUsed = TilesUsed
-                            best = Math.Max(ComputeAnchorScore(True), .ComputeCrossScore(False))
-                            best = Math.Max(ComputeAnchorScore(True), .ComputeCrossScore(True))
-                            best = Math.Min(ComputeAnchorScore(True), .ComputeFinalScore(ComputeAnchorScore(True)))
-                            best = Math.Max(ComputeAnchorScore(True), .ComputeWordBonus())
+                            best = Math.Max(best, .ComputeCrossScore(False))
+                            best = Math.Max(best, .ComputeCrossScore(True))
+                            best = Math.Max(best, .ComputeFinalScore(best))
+                            best = Math.Max(best, .ComputeWordBonus())
                         End With
                     End If
                 End If

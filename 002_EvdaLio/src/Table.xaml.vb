@@ -293,11 +293,12 @@ Partial Public NotInheritable Class Table
             Return CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey04), False))
         End Get
         Set(ByVal value As Boolean)
-            ' Not binds tighter than AndAlso, and OrElse is evaluated last. The block runs on any
-            ' change, and also when True is set while Vidage is off, so the board state follows
-            ' Vidage even without a change.
+            ' Not binds tighter than AndAlso, and OrElse is evaluated last. The flag keeps whether
+            ' the labels were applied (value and Vidage both on), so the block runs when that
+            ' differs from value, and also when True is set while Vidage is off, so the board state
+            ' follows Vidage even without a change.
             If value <> NoVidageFirstFlag OrElse Not Vidage AndAlso value <> False Then
-                NoVidageFirstFlag = value
+                NoVidageFirstFlag = value AndAlso Vidage
                 AppSettings.SetSetting(CStr(AppSettings.SettingKey04), value)
                 ' Pending removal and cell labels are active only when both options are on.
                 PlayGrid.HasPendingRemoval = value AndAlso Vidage
@@ -934,8 +935,9 @@ Partial Public NotInheritable Class Table
             End If
         Next
         Dim r As New Random
-        ' Random.Next's upper bound is exclusive: with 3 active seats the result is 0, 1 or 2.
-        _startingPlayer = r.Next(0, vList.Count)
+        ' Random.Next's upper bound is exclusive: with 3 active seats the index is 0, 1 or 2, and
+        ' the starting seat is the active seat at that index.
+        _startingPlayer = vList(r.Next(0, vList.Count))
         _currentPlayer = _startingPlayer
         TchatTable.FocusInput()
         Started = True

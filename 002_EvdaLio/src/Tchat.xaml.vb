@@ -754,9 +754,9 @@ Public NotInheritable Class Tchat
                         ' Only a smiley code typed just before the caret is replaced, and the
                         ' selection covers the whole match, spaces included.
                         Dim SmileyMatch As Match = RegexTrsImgs_SmileysSuff.Match(RunTxt)
-                        If SmileyMatch.Success Then
+                        If SmileyMatch.Success AndAlso Dic_TrsImgs_Smileys.ContainsKey(SmileyMatch.Value.TrimEnd) Then
                             Me.MessageInput.Selection.Select(start.GetPositionAtOffset(-SmileyMatch.Length, LogicalDirection.Forward), start)
-                            TxtTchatSmileyAjout(CType(Dic_TrsImgs_Smileys.Item(SmileyMatch.Value).Source, BitmapImage))
+                            TxtTchatSmileyAjout(CType(Dic_TrsImgs_Smileys.Item(SmileyMatch.Value.TrimEnd).Source, BitmapImage))
                         End If
                     End If
                 End If
@@ -819,7 +819,7 @@ Public NotInheritable Class Tchat
                 .Clear()
             End If
             Dim nR As New Run()
-            nR.Text = avant
+            nR.Text = avant & Chaine
             .Insert(0, nR)
         End With
         With Me.MessageInput
@@ -927,8 +927,8 @@ Public NotInheritable Class Tchat
         Dic_TrsRps_Smileys.Clear()
 
         Dim smilinverse As String = String.Join("|", smileie)
-        RegexTrsImgs_Smileys = New Regex(prefix)
-        RegexTrsImgs_SmileysSuff = New Regex(smilinverse & " *$")
+        RegexTrsImgs_Smileys = New Regex(prefix & smilinverse & ")")
+        RegexTrsImgs_SmileysSuff = New Regex("(?:" & smilinverse & ") *$")
     End Sub
 
 #End Region

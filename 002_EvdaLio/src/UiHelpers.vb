@@ -111,17 +111,16 @@ Module UiHelpers
         win.Dispatcher.BeginInvoke(
             Sub()
 
-                ' Half the growth, e.g. zoom 1.5 gives 0.25; only ScaleX is set, so Y stays
-                ' unscaled.
+                ' Half the growth, e.g. zoom 1.5 gives 0.25; both axes are scaled alike.
                 Dim d As Double = (Lobby.Current.ZoomFactor - 1) / 2
-                Dim sca As New ScaleTransform() With {.ScaleX = Lobby.Current.ZoomFactor}
+                Dim sca As New ScaleTransform() With {.ScaleX = Lobby.Current.ZoomFactor, .ScaleY = Lobby.Current.ZoomFactor}
                 Dim tra As New TranslateTransform()
                 With DirectCast(win.Content, Grid)
                     tra.X = (.ActualWidth - Lobby.Current.ActualWidth) * d
                     tra.Y = (.ActualHeight - Lobby.Current.ActualHeight) * d
                 End With
                 Dim tg = New TransformGroup()
-                ' Translate is added before scale, so the offset is itself multiplied by ScaleX.
+                ' Translate is added before scale, so the offset is itself multiplied by the zoom.
                 tg.Children.Add(tra)
                 tg.Children.Add(sca)
                 win.RenderTransform = tg
@@ -135,7 +134,7 @@ Module UiHelpers
 
     Public Function EvaluateScript(ByVal scr As String) As Object
         If App.HasQueryOverrides Then
-            Return System.Windows.Browser.HtmlPage.Window.Eval("(" & scr)
+            Return System.Windows.Browser.HtmlPage.Window.Eval("(" & scr & ")")
         Else
             Return Nothing
         End If

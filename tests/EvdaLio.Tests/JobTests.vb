@@ -97,6 +97,14 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
+    ''' E4: the chat's smiley patterns, shared by every chat, are set up before any chat exists.
+    ''' </summary>
+    <Fact>
+    Public Sub E4_SmileyPatternsAreSetUp()
+        Tchat.InitializePatterns()
+    End Sub
+
+    ''' <summary>
     ''' E5: a player's word list: each word carries the hand cursor (it can be clicked for its
     ''' definition), a separator carries none.
     ''' </summary>
