@@ -240,6 +240,7 @@ Partial Public NotInheritable Class Options
 
         ' Retrait du gestionnaire d'evenement
         RemoveHandler CType(sender, DispatcherTimer).Tick, AddressOf OnDispatchDelayTick
+        CType(sender, DispatcherTimer).Stop()
 
         ' Pointeur sur le champs de saisie
         Dim obj As TextBox = OptTable.txtNom
