@@ -7,9 +7,9 @@ set -e
 here=$(cd "$(dirname "$0")" && pwd)
 root=$(cd "$here/../.." && pwd)
 port=${PORT:-8765}
-app=$root/001_Cynevex/src/bin/Debug/net48/Cynevex.exe
+app=$root/src/Cynevex/bin/Debug/net48/Cynevex.exe
 dotnet build -nologo -v q "$here/GameServer.vbproj"
-dotnet build -nologo -v q "$root/001_Cynevex/src/Cynevex.vbproj"
+dotnet build -nologo -v q "$root/src/Cynevex/Cynevex.vbproj"
 mono "$here/bin/Debug/net48/GameServer.exe" "$port" "$@" &
 server=$!
 trap 'kill $server 2>/dev/null' EXIT
