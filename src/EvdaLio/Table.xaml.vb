@@ -76,7 +76,7 @@ Partial Public NotInheritable Class Table
     Public WithEvents DlgOptions As Options
     Private _pauseInterval As TimeSpan
     Private _robotDelay As TimeSpan
-    Public _solver As Solver
+    Public _solver As WordGrid
     Public WithEvents Calculator As New BackgroundWorker
     Public Shared _calcPending As Boolean
     Private WithEvents dtRobotPlay As New DispatcherTimer
@@ -108,7 +108,7 @@ Partial Public NotInheritable Class Table
         Next
         For i As Integer = 1 To 3
             ' Seats 1 to 3 get the looked-up label followed by their seat number.
-            CType(Me._players(i).RobotCheckBox, ContentControl).Content = StringLookup.LoadString(-2087661087) & i
+            CType(Me._players(i).RobotCheckBox, ContentControl).Content = EncryptedResources.LoadString(-2087661087) & i
         Next
         _chronoDisplay = _chronoDisplay
         DtChrono.Interval = CType(unitTimeChrono, TimeSpan)
@@ -117,12 +117,12 @@ Partial Public NotInheritable Class Table
         Me.BgColors(1) = Color.FromArgb(255, 0, 100, 0)
         Me.BgColors(2) = Color.FromArgb(255, 0, 0, 151)
         Me.BgColors(3) = Color.FromArgb(255, 255, 183, 0)
-        SetPlayerName(CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey06), StringLookup.LoadString(-2087662728))), 0)
+        SetPlayerName(CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey06), EncryptedResources.LoadString(-2087662728))), 0)
         For Each aJoueur As Joueur In _players.Skip(1)
             CType(aJoueur.CoteComboBox, Selector).SelectedItem = CStr(BotCote)
             AddHandler CType(aJoueur.CoteComboBox, Selector).SelectionChanged, AddressOf aJoueur.CbxCote_SelectionChanged
         Next
-        _maxChronoSpan = TimeSpan.Parse(StringLookup.LoadString(-2087665356) & MaxChronoStr)
+        _maxChronoSpan = TimeSpan.Parse(EncryptedResources.LoadString(-2087665356) & MaxChronoStr)
         ' These self-assignments run each setter on its own stored value, pushing the saved
         ' options into the image, the board and the players. NoVidageFirst is applied only when
         ' Vidage is on.
@@ -132,12 +132,12 @@ Partial Public NotInheritable Class Table
         With Rack
             ' Six locked command pieces fill rack slots 0 to 5 before the game. The Started setter
             ' removes the same six slots.
-            Dim cmds As String() = {StringLookup.LoadString(-2087662841), _
-                                    StringLookup.LoadString(-2087662833), _
-                                    StringLookup.LoadString(-2087662825), _
-                                    StringLookup.LoadString(-2087662817), _
-                                    StringLookup.LoadString(-2087662311), _
-                                    StringLookup.LoadString(-2087661298)}
+            Dim cmds As String() = {EncryptedResources.LoadString(-2087662841), _
+                                    EncryptedResources.LoadString(-2087662833), _
+                                    EncryptedResources.LoadString(-2087662825), _
+                                    EncryptedResources.LoadString(-2087662817), _
+                                    EncryptedResources.LoadString(-2087662311), _
+                                    EncryptedResources.LoadString(-2087661298)}
             For i As Integer = 0 To 5
                 .AddPiece(cmds(i), i, True).SetLocked(True)
             Next
@@ -217,13 +217,13 @@ Partial Public NotInheritable Class Table
     End Sub
 
     Public Function GetTableName() As String
-        Return CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey06), StringLookup.LoadString(-2087662728)))
+        Return CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey06), EncryptedResources.LoadString(-2087662728)))
     End Function
 
     Public Sub SetTableName(ByVal value As String)
         AppSettings.SetSetting(CStr(AppSettings.SettingKey06), value)
         Joueur1.PlayerName = value
-        OnPropertyChanged(StringLookup.LoadString(-2087662502))
+        OnPropertyChanged(EncryptedResources.LoadString(-2087662502))
     End Sub
 
     Public Property Points() As Integer
@@ -232,8 +232,8 @@ Partial Public NotInheritable Class Table
         End Get
         Set(ByVal value As Integer)
             AppSettings.SetSetting(CStr(AppSettings.SettingKey01), value)
-            OnPropertyChanged(StringLookup.LoadString(-2087662150))
-            OnPropertyChanged(StringLookup.LoadString(-2087662809))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087662150))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087662809))
         End Set
     End Property
 
@@ -243,18 +243,18 @@ Partial Public NotInheritable Class Table
         End Get
         Set(ByVal value As String)
             SetChronoText(value)
-            OnPropertyChanged(StringLookup.LoadString(-2087657956))
-            OnPropertyChanged(StringLookup.LoadString(-2087662789))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087657956))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087662789))
         End Set
     End Property
 
     Public Property MaxChronoStr() As String
         Get
-            Return CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey05), StringLookup.LoadString(-2087662641)))
+            Return CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey05), EncryptedResources.LoadString(-2087662641)))
         End Get
         Set(ByVal value As String)
             AppSettings.SetSetting(CStr(AppSettings.SettingKey05), value)
-            OnPropertyChanged(StringLookup.LoadString(-2087662519))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087662519))
         End Set
     End Property
 
@@ -264,10 +264,10 @@ Partial Public NotInheritable Class Table
         End Get
         Set(ByVal value As Boolean)
             AppSettings.SetSetting(CStr(AppSettings.SettingKey02), value)
-            UpdateSImage(ImgOptionS, value, StringLookup.LoadString(-2087662629), StringLookup.LoadString(-2087662604), _
-            StringLookup.LoadString(-2087662719))
-            OnPropertyChanged(StringLookup.LoadString(-2087665315))
-            OnPropertyChanged(StringLookup.LoadString(-2087662710))
+            UpdateSImage(ImgOptionS, value, EncryptedResources.LoadString(-2087662629), EncryptedResources.LoadString(-2087662604), _
+            EncryptedResources.LoadString(-2087662719))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087665315))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087662710))
         End Set
     End Property
 
@@ -335,7 +335,7 @@ Partial Public NotInheritable Class Table
         SetExtraFlag(TP)
         MaxChronoStr = Ch
         ' Initialiser le chrono de la table
-        _maxChronoSpan = TimeSpan.Parse(StringLookup.LoadString(-2087665356) & Ch)
+        _maxChronoSpan = TimeSpan.Parse(EncryptedResources.LoadString(-2087665356) & Ch)
         AppSettings.SetSetting(AppSettings.NameKey08, Niveau)
     End Sub
 
@@ -377,19 +377,19 @@ Partial Public NotInheritable Class Table
             ' Each active seat's score text is reset when the game starts or stops.
             For Each aP As Joueur In _players
                 If aP.IsBotActive() Then
-                    aP.Score = StringLookup.LoadString(-2087661306)
+                    aP.Score = EncryptedResources.LoadString(-2087661306)
                 End If
             Next
             btnCommencer.IsEnabled = False
             tChrono.Stop()
             ' The start sound is skipped when the round index equals the starting player.
             If value AndAlso GetRoundIndex() <> _startingPlayer Then
-                Helpers.RestartMedia(Lobby.Current.SndStart)
+                UiHelpers.RestartMedia(Lobby.Current.SndStart)
             End If
             If value AndAlso GetRoundIndex() = 0 Then
                 For Each aP As Joueur In _players
-                    aP.NotifyPropertyChanged(StringLookup.LoadString(-2087661149))
-                    aP.NotifyPropertyChanged(StringLookup.LoadString(-2087661168))
+                    aP.NotifyPropertyChanged(EncryptedResources.LoadString(-2087661149))
+                    aP.NotifyPropertyChanged(EncryptedResources.LoadString(-2087661168))
                 Next
             End If
             With Rack
@@ -397,7 +397,7 @@ Partial Public NotInheritable Class Table
                     .RemovePiece(.FindPieceBySlot(i))
                 Next
             End With
-            OnPropertyChanged(StringLookup.LoadString(-2087662689))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087662689))
         End Set
     End Property
 
@@ -424,10 +424,10 @@ Partial Public NotInheritable Class Table
                 If RestartTimerFlag Then
                     RestartTimerFlag = False
                 Else
-                    Helpers.RestartMedia(Lobby.Current.SndTour)
+                    UiHelpers.RestartMedia(Lobby.Current.SndTour)
                 End If
             End If
-            OnPropertyChanged(StringLookup.LoadString(-2087662675))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087662675))
         End Set
     End Property
 
@@ -437,7 +437,7 @@ Partial Public NotInheritable Class Table
         End Get
         Set(ByVal value As Boolean)
             QuotaFlag = value
-            OnPropertyChanged(StringLookup.LoadString(-2087662663))
+            OnPropertyChanged(EncryptedResources.LoadString(-2087662663))
         End Set
     End Property
 
@@ -465,16 +465,16 @@ Partial Public NotInheritable Class Table
             Next
             If Not PlayGrid.HasEnded Then
                 .RefreshWords()
-                Helpers.RestartMedia(Lobby.Current.SndValide)
+                UiHelpers.RestartMedia(Lobby.Current.SndValide)
             End If
         End With
         ' Once the board reports HasEnded, the current player collects their bonus count. Then
         ' every active player's words, bonus text and BonusCounts entry are cleared.
         If PlayGrid.HasEnded Then
             Lobby.Current.SndTour.Stop()
-            Helpers.RestartMedia(Lobby.Current.SndVidage)
+            UiHelpers.RestartMedia(Lobby.Current.SndVidage)
             With _players(_currentPlayer)
-                .Score = CStr(Helpers.ParseIntOrZero(.Score) + PlayGrid.BonusCounts(_currentPlayer))
+                .Score = CStr(UiHelpers.ParseIntOrZero(.Score) + PlayGrid.BonusCounts(_currentPlayer))
             End With
             For Each aP As Joueur In _players
                 If aP.IsBotActive() Then
@@ -491,13 +491,13 @@ Partial Public NotInheritable Class Table
         For i As Integer = 0 To 3
             With _players(i)
                 If .PlayerName <> String.Empty Then
-                    .Score = CStr(Helpers.ParseIntOrZero(.Score) - PlayGrid.TileCounts(i))
+                    .Score = CStr(UiHelpers.ParseIntOrZero(.Score) - PlayGrid.TileCounts(i))
                     If Vidage AndAlso Not PlayGrid.HasEnded Then
                         .Bonus = CStr(PlayGrid.BonusCounts(i))
                     End If
                     ' Any named player reaching Points ends the game. The name shown in the result
                     ' comes from ComputeWinner's own score ranking, not from this loop.
-                    If Helpers.ParseIntOrZero(.Score) >= Points Then
+                    If UiHelpers.ParseIntOrZero(.Score) >= Points Then
                         winnerName = .PlayerName
                     End If
                 End If
@@ -520,10 +520,10 @@ Partial Public NotInheritable Class Table
     End Sub
 
     Protected Friend Sub AdvanceTurn()
-        Helpers.RestartMedia(Lobby.Current.SndRate)
+        UiHelpers.RestartMedia(Lobby.Current.SndRate)
         ' The player's name is added in front of the pass text only for seats other than 0.
-        TchatTable.AppendMessage(If(_currentPlayer <> 0, _players(_currentPlayer).PlayerName & StringLookup.LoadString(-2087663035), String.Empty) & _
-                                 Helpers.SharedInstance.GetPassText(), False, BrushPalette.BorderBrush, FontWeights.Normal, False, False)
+        TchatTable.AppendMessage(If(_currentPlayer <> 0, _players(_currentPlayer).PlayerName & EncryptedResources.LoadString(-2087663035), String.Empty) & _
+                                 UiHelpers.SharedInstance.GetPassText(), False, BrushPalette.BorderBrush, FontWeights.Normal, False, False)
         Dim previousPlayer As Integer = _currentPlayer
         _currentPlayer = GetNextPlayer(previousPlayer)
         ' A full round of passes ends play. The first pass records who passed, and when the turn
@@ -560,7 +560,7 @@ Partial Public NotInheritable Class Table
         Dim tiles As String = Rack.DrawTiles(value <> 0)
         If tiles.Length < 2 AndAlso value <> 0 Then
             Dim ranking = _players.Where(Function(p) p.PlayerName <> String.Empty AndAlso p.IsBotActive()) _
-                                  .OrderByDescending(Function(p) Helpers.ParseIntOrZero(p.Score))
+                                  .OrderByDescending(Function(p) UiHelpers.ParseIntOrZero(p.Score))
             ComputeWinner(ranking.ElementAtOrDefault(0).PlayerName, True)
         End If
     End Sub
@@ -720,7 +720,7 @@ Partial Public NotInheritable Class Table
         ' The warning sound starts at exactly 10 seconds left.
         If _chronoRemaining.TotalSeconds = 10 Then
             If Actif OrElse Lobby.Current.ReadFlag() Then
-                Helpers.RestartMedia(Lobby.Current.SndChrono)
+                UiHelpers.RestartMedia(Lobby.Current.SndChrono)
             End If
         End If
         ' Each tick toggles the current player's colors so the seat blinks. Mode 0 takes the
@@ -815,8 +815,8 @@ Partial Public NotInheritable Class Table
         If _finished Then Return
         ' ranking covers active seats only; named covers every seat with a name. Both are sorted
         ' by score, highest first.
-        Dim ranking = _players.Where(Function(p) p.IsBotActive()).OrderByDescending(Function(p) Helpers.ParseIntOrZero(p.Score))
-        Dim named = _players.OrderByDescending(Function(p) Helpers.ParseIntOrZero(p.Score)).Where(Function(p) p.PlayerName <> String.Empty)
+        Dim ranking = _players.Where(Function(p) p.IsBotActive()).OrderByDescending(Function(p) UiHelpers.ParseIntOrZero(p.Score))
+        Dim named = _players.OrderByDescending(Function(p) UiHelpers.ParseIntOrZero(p.Score)).Where(Function(p) p.PlayerName <> String.Empty)
         Dim isDraw As Boolean = False
         ' Draw rules. With two or more active players, compareTop makes it a draw when the top two
         ' Score values are equal; otherwise, with _tieBreakEnabled, it is a draw only when all
@@ -825,16 +825,16 @@ Partial Public NotInheritable Class Table
             If compareTop Then
                 isDraw = ranking.ElementAtOrDefault(0).Score = ranking.ElementAtOrDefault(1).Score
             ElseIf _tieBreakEnabled Then
-                isDraw = named.Sum(Function(p) Helpers.ParseIntOrZero(p.Score)) = 0
+                isDraw = named.Sum(Function(p) UiHelpers.ParseIntOrZero(p.Score)) = 0
             End If
-        ElseIf named.Sum(Function(p) Helpers.ParseIntOrZero(p.Score)) = 0 Then
+        ElseIf named.Sum(Function(p) UiHelpers.ParseIntOrZero(p.Score)) = 0 Then
             isDraw = True
         End If
         ShowResultDialog(isDraw, ranking.ElementAtOrDefault(0).PlayerName)
     End Sub
 
     Private Sub btnAide_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnAide.Click
-        Lobby.Current.AddHelpPanel(StringLookup.LoadString(-2087660347))
+        Lobby.Current.AddHelpPanel(EncryptedResources.LoadString(-2087660347))
     End Sub
 
     Public Property BotCote() As Integer
@@ -844,7 +844,7 @@ Partial Public NotInheritable Class Table
         Set(ByVal value As Integer)
             AppSettings.SetSetting(AppSettings.NameKey07, value)
             For Each aP As Joueur In From j In _players.Skip(1) Select j
-                aP.NotifyPropertyChanged(StringLookup.LoadString(-2087661497))
+                aP.NotifyPropertyChanged(EncryptedResources.LoadString(-2087661497))
             Next
         End Set
     End Property
@@ -910,7 +910,7 @@ Partial Public NotInheritable Class Table
             .PlayerName = aName
             ' Every seat except 0 is flagged.
             .IsFlagged = aNO <> 0
-            .NotifyPropertyChanged(StringLookup.LoadString(-2087661497))
+            .NotifyPropertyChanged(EncryptedResources.LoadString(-2087661497))
             .SetActive(True)
         End With
         SetQuotaCount(GetQuotaCount() + 1)
@@ -958,7 +958,7 @@ Partial Public NotInheritable Class Table
             ' A DialogResult of Nothing counts as False here.
             If .DialogResult Then
                 Lobby.Current.Dispatcher.BeginInvoke(Sub()
-                                                         Helpers.EvaluateScript(StringLookup.LoadString(-2087663210))
+                                                         UiHelpers.EvaluateScript(EncryptedResources.LoadString(-2087663210))
                                                      End Sub)
             End If
         End With
@@ -977,7 +977,7 @@ Partial Public NotInheritable Class Table
             UnsubscribeChronoTick()
             ClearBoard()
             Lobby.Current.Dispatcher.BeginInvoke(Sub()
-                                                     Helpers.EvaluateScript(StringLookup.LoadString(-2087663210))
+                                                     UiHelpers.EvaluateScript(EncryptedResources.LoadString(-2087663210))
                                                  End Sub)
         End If
     End Sub
@@ -988,7 +988,7 @@ Partial Public NotInheritable Class Table
     ''' must be the active one), and the robot seems to think for the bot speed setting, in seconds.
     ''' </summary>
     Private Sub PrepareBotTurn()
-        If _solver Is Nothing Then _solver = New Solver()
+        If _solver Is Nothing Then _solver = New WordGrid()
         _robotDelay = TimeSpan.FromSeconds(CInt(AppSettings.GetOrAddSetting(AppSettings.NameKey08, 2)))
     End Sub
 
@@ -1045,7 +1045,7 @@ Partial Public NotInheritable Class Table
 
     Private Sub PlayBotMove()
         Try
-            Dim aMove As Move = _solver.Origin
+            Dim aMove As Placement = _solver.Origin
             If aMove IsNot Nothing Then
                 Dim word As String = aMove.Text.ToUpper(CultureInfo.CurrentCulture)
                 If aMove.IsHorizontal Then
@@ -1138,39 +1138,39 @@ Partial Public NotInheritable Class Table
             Return
         End If
         _contentLoaded = True
-        Application.LoadComponent(Me, New Uri(StringLookup.LoadString(-2087663026), UriKind.Relative))
-        Me.Can = CType(Me.FindName(StringLookup.LoadString(-2087662987)), Canvas)
-        Me.RootGrid = CType(Me.FindName(StringLookup.LoadString(-2087662977)), Grid)
-        Me.LayoutRoot = CType(Me.FindName(StringLookup.LoadString(-2087660298)), Border)
-        Me.MainGrid = CType(Me.FindName(StringLookup.LoadString(-2087661396)), Grid)
-        Me.GridLeft = CType(Me.FindName(StringLookup.LoadString(-2087663092)), Grid)
-        Me.GridJeu = CType(Me.FindName(StringLookup.LoadString(-2087663075)), Grid)
-        Me.GridGrille = CType(Me.FindName(StringLookup.LoadString(-2087663061)), Grid)
-        Me.PlayGrid = CType(Me.FindName(StringLookup.LoadString(-2087661102)), Grille)
-        Me.Rint = CType(Me.FindName(StringLookup.LoadString(-2087663046)), Grid)
-        Me.GridChevalet = CType(Me.FindName(StringLookup.LoadString(-2087662905)), Grid)
-        Me.ConteneurChevalet = CType(Me.FindName(StringLookup.LoadString(-2087662888)), Grid)
-        Me.Rack = CType(Me.FindName(StringLookup.LoadString(-2087660894)), Chevalet)
-        Me.btnCommencer = CType(Me.FindName(StringLookup.LoadString(-2087662864)), System.Windows.Controls.Button)
-        Me.btnValider = CType(Me.FindName(StringLookup.LoadString(-2087664919)), System.Windows.Controls.Button)
-        Me.Splitter = CType(Me.FindName(StringLookup.LoadString(-2087662971)), System.Windows.Controls.GridSplitter)
-        Me.TchatTable = CType(Me.FindName(StringLookup.LoadString(-2087662958)), Tchat)
-        Me.GridRight = CType(Me.FindName(StringLookup.LoadString(-2087662939)), Grid)
-        Me.GridParticipants = CType(Me.FindName(StringLookup.LoadString(-2087662923)), Grid)
-        Me.gridJoueurs = CType(Me.FindName(StringLookup.LoadString(-2087663286)), Grid)
-        Me.Joueur1 = CType(Me.FindName(StringLookup.LoadString(-2087663268)), Joueur)
-        Me.Joueur2 = CType(Me.FindName(StringLookup.LoadString(-2087663254)), Joueur)
-        Me.Joueur3 = CType(Me.FindName(StringLookup.LoadString(-2087663240)), Joueur)
-        Me.Joueur4 = CType(Me.FindName(StringLookup.LoadString(-2087663354)), Joueur)
-        Me.GridOptions = CType(Me.FindName(StringLookup.LoadString(-2087663340)), Grid)
-        Me.txtChrono = CType(Me.FindName(StringLookup.LoadString(-2087663322)), TextBlock)
-        Me.StackPoints = CType(Me.FindName(StringLookup.LoadString(-2087663306)), StackPanel)
-        Me.TxtPoints = CType(Me.FindName(StringLookup.LoadString(-2087663160)), TextBlock)
-        Me.ImgOptionS = CType(Me.FindName(StringLookup.LoadString(-2087663144)), Image)
-        Me.GridCmd = CType(Me.FindName(StringLookup.LoadString(-2087663125)), Grid)
-        Me.btnOptions = CType(Me.FindName(StringLookup.LoadString(-2087659100)), System.Windows.Controls.Button)
-        Me.btnAide = CType(Me.FindName(StringLookup.LoadString(-2087663111)), System.Windows.Controls.Button)
-        Me.btnQuitter = CType(Me.FindName(StringLookup.LoadString(-2087663225)), System.Windows.Controls.Button)
+        Application.LoadComponent(Me, New Uri(EncryptedResources.LoadString(-2087663026), UriKind.Relative))
+        Me.Can = CType(Me.FindName(EncryptedResources.LoadString(-2087662987)), Canvas)
+        Me.RootGrid = CType(Me.FindName(EncryptedResources.LoadString(-2087662977)), Grid)
+        Me.LayoutRoot = CType(Me.FindName(EncryptedResources.LoadString(-2087660298)), Border)
+        Me.MainGrid = CType(Me.FindName(EncryptedResources.LoadString(-2087661396)), Grid)
+        Me.GridLeft = CType(Me.FindName(EncryptedResources.LoadString(-2087663092)), Grid)
+        Me.GridJeu = CType(Me.FindName(EncryptedResources.LoadString(-2087663075)), Grid)
+        Me.GridGrille = CType(Me.FindName(EncryptedResources.LoadString(-2087663061)), Grid)
+        Me.PlayGrid = CType(Me.FindName(EncryptedResources.LoadString(-2087661102)), Grille)
+        Me.Rint = CType(Me.FindName(EncryptedResources.LoadString(-2087663046)), Grid)
+        Me.GridChevalet = CType(Me.FindName(EncryptedResources.LoadString(-2087662905)), Grid)
+        Me.ConteneurChevalet = CType(Me.FindName(EncryptedResources.LoadString(-2087662888)), Grid)
+        Me.Rack = CType(Me.FindName(EncryptedResources.LoadString(-2087660894)), Chevalet)
+        Me.btnCommencer = CType(Me.FindName(EncryptedResources.LoadString(-2087662864)), System.Windows.Controls.Button)
+        Me.btnValider = CType(Me.FindName(EncryptedResources.LoadString(-2087664919)), System.Windows.Controls.Button)
+        Me.Splitter = CType(Me.FindName(EncryptedResources.LoadString(-2087662971)), System.Windows.Controls.GridSplitter)
+        Me.TchatTable = CType(Me.FindName(EncryptedResources.LoadString(-2087662958)), Tchat)
+        Me.GridRight = CType(Me.FindName(EncryptedResources.LoadString(-2087662939)), Grid)
+        Me.GridParticipants = CType(Me.FindName(EncryptedResources.LoadString(-2087662923)), Grid)
+        Me.gridJoueurs = CType(Me.FindName(EncryptedResources.LoadString(-2087663286)), Grid)
+        Me.Joueur1 = CType(Me.FindName(EncryptedResources.LoadString(-2087663268)), Joueur)
+        Me.Joueur2 = CType(Me.FindName(EncryptedResources.LoadString(-2087663254)), Joueur)
+        Me.Joueur3 = CType(Me.FindName(EncryptedResources.LoadString(-2087663240)), Joueur)
+        Me.Joueur4 = CType(Me.FindName(EncryptedResources.LoadString(-2087663354)), Joueur)
+        Me.GridOptions = CType(Me.FindName(EncryptedResources.LoadString(-2087663340)), Grid)
+        Me.txtChrono = CType(Me.FindName(EncryptedResources.LoadString(-2087663322)), TextBlock)
+        Me.StackPoints = CType(Me.FindName(EncryptedResources.LoadString(-2087663306)), StackPanel)
+        Me.TxtPoints = CType(Me.FindName(EncryptedResources.LoadString(-2087663160)), TextBlock)
+        Me.ImgOptionS = CType(Me.FindName(EncryptedResources.LoadString(-2087663144)), Image)
+        Me.GridCmd = CType(Me.FindName(EncryptedResources.LoadString(-2087663125)), Grid)
+        Me.btnOptions = CType(Me.FindName(EncryptedResources.LoadString(-2087659100)), System.Windows.Controls.Button)
+        Me.btnAide = CType(Me.FindName(EncryptedResources.LoadString(-2087663111)), System.Windows.Controls.Button)
+        Me.btnQuitter = CType(Me.FindName(EncryptedResources.LoadString(-2087663225)), System.Windows.Controls.Button)
     End Sub
 #End Region
 
