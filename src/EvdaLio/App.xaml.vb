@@ -29,7 +29,7 @@ Partial Public NotInheritable Class App
 
 		params = Nothing
 
-		Difficulty = CInt(AppSettings.GetOrAddSetting(AppSettings.NameKey10, 1))
+		Difficulty = CInt(AppSettings.GetOrAddSetting(AppSettings.DifficultyKey, 1))
 
 		'Pour la transformation de la barre de temps
 		With Resources

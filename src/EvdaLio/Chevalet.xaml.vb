@@ -28,7 +28,7 @@ Partial Public NotInheritable Class Chevalet
 	Public RemainingTiles As Integer
 	Friend CurrentIndex As Integer
 
-	Public Shared AnimationStyle As AnimationKind = CType(CInt(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey12), 1)), AnimationKind)
+	Public Shared AnimationStyle As AnimationKind = CType(CInt(AppSettings.GetOrAddSetting(AppSettings.AnimationStyleKey, 1)), AnimationKind)
 	Private Shared ReponsesVoyellesAutorisees As New List(Of String)
 
 	Public Shared Sub InitializeTables()

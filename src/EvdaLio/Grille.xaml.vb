@@ -55,7 +55,7 @@ Partial Public NotInheritable Class Grille
     Friend Controller As CrosswordCursor
     Private _inputEnabled As Boolean
     '
-    Friend Shared AnimationMode As Integer = CInt(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey13), 3))
+    Friend Shared AnimationMode As Integer = CInt(AppSettings.GetOrAddSetting(AppSettings.AnimationModeKey, 3))
 
 
     Public Sub New()

@@ -26,7 +26,7 @@ Implements IVisibilityTarget, INotifyPropertyChanged
         End With
         ' Assigned to the field, so no PropertyChanged is raised for BotCote. AvecS, Vidage and
         ' NoVidageFirst below are loaded the same way.
-        _botcote = CStr(AppSettings.GetOrAddSetting(AppSettings.NameKey07, Nothing))
+        _botcote = CStr(AppSettings.GetOrAddSetting(AppSettings.BotCoteKey, Nothing))
         With cbxBotCote.Items
             ' Nineteen ratings, 3000 down to 1200, kept as text to match the string BotCote.
             For i As Integer = 3000 To 1200 Step -100
@@ -40,17 +40,17 @@ Implements IVisibilityTarget, INotifyPropertyChanged
             Next
         End With
         ' Defaults to 2 when no speed is stored.
-        BotSpeed = CInt(AppSettings.GetOrAddSetting(AppSettings.NameKey08, 2))
+        BotSpeed = CInt(AppSettings.GetOrAddSetting(AppSettings.BotSpeedKey, 2))
 
 
-        PlayerName = CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey06), Nothing))
+        PlayerName = CStr(AppSettings.GetOrAddSetting(AppSettings.PlayerNameKey, Nothing))
         ' A Nothing value converts to 0 here and to False in the CBool lines.
-        Score = CInt(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey01), Nothing))
-        Chrono = CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey05), Nothing))
-        _avecS = CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey02), Nothing))
-        _vidage = CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey03), Nothing))
+        Score = CInt(AppSettings.GetOrAddSetting(AppSettings.PointsKey, Nothing))
+        Chrono = CStr(AppSettings.GetOrAddSetting(AppSettings.MaxChronoKey, Nothing))
+        _avecS = CBool(AppSettings.GetOrAddSetting(AppSettings.AvecSKey, Nothing))
+        _vidage = CBool(AppSettings.GetOrAddSetting(AppSettings.VidageKey, Nothing))
         ' Kept as Object. The NoVidageFirst getter converts it on each read.
-        _novidagefirst = AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey04), Nothing)
+        _novidagefirst = AppSettings.GetOrAddSetting(AppSettings.NoVidageFirstKey, Nothing)
     End Sub
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
@@ -227,16 +227,16 @@ Implements IVisibilityTarget, INotifyPropertyChanged
             End With
         End If
 
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey06), PlayerName)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey01), Score)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey05), Chrono)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey02), AvecS)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey03), Vidage)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey04), NoVidageFirst)
+        AppSettings.SetSetting(AppSettings.PlayerNameKey, PlayerName)
+        AppSettings.SetSetting(AppSettings.PointsKey, Score)
+        AppSettings.SetSetting(AppSettings.MaxChronoKey, Chrono)
+        AppSettings.SetSetting(AppSettings.AvecSKey, AvecS)
+        AppSettings.SetSetting(AppSettings.VidageKey, Vidage)
+        AppSettings.SetSetting(AppSettings.NoVidageFirstKey, NoVidageFirst)
         ' BotCote is stored as text and BotSpeed as an integer, matching the CStr and CInt reads
         ' in the constructor.
-        AppSettings.SetSetting(AppSettings.NameKey07, BotCote)
-        AppSettings.SetSetting(AppSettings.NameKey08, BotSpeed)
+        AppSettings.SetSetting(AppSettings.BotCoteKey, BotCote)
+        AppSettings.SetSetting(AppSettings.BotSpeedKey, BotSpeed)
     End Sub
 
     ''' <summary>

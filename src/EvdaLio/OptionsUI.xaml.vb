@@ -13,7 +13,7 @@ Implements IVisibilityTarget, INotifyPropertyChanged
 
         ' Stays 0 when the stored value matches no case, so the first language is selected.
         Dim indexLangue As Integer
-        Select Case AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey07), Nothing)
+        Select Case AppSettings.GetOrAddSetting(AppSettings.LanguageKey, Nothing)
             Case EncryptedResources.LoadString(-2087659718)
                 indexLangue = 0
             Case EncryptedResources.LoadString(-2087659579)
@@ -25,7 +25,7 @@ Implements IVisibilityTarget, INotifyPropertyChanged
 
         ' Falls back to 0 for the start screen in the same way.
         Dim indexStart As Integer
-        Select Case AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey08), Nothing)
+        Select Case AppSettings.GetOrAddSetting(AppSettings.StartKey, Nothing)
             Case EncryptedResources.LoadString(-2087665567)
                 indexStart = 0
             Case EncryptedResources.LoadString(-2087660794)
@@ -43,9 +43,9 @@ Implements IVisibilityTarget, INotifyPropertyChanged
         cbxStart.SelectedIndex = indexStart
 
         ' A Nothing value converts to False.
-        DisplayNotifications = CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey10), Nothing))
-        ShowStatusbar = CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey11), Nothing))
-        CheckVersion = CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey09), Nothing))
+        DisplayNotifications = CBool(AppSettings.GetOrAddSetting(AppSettings.DisplayNotificationsKey, Nothing))
+        ShowStatusbar = CBool(AppSettings.GetOrAddSetting(AppSettings.ShowStatusbarKey, Nothing))
+        CheckVersion = CBool(AppSettings.GetOrAddSetting(AppSettings.CheckVersionKey, Nothing))
     End Sub
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
@@ -100,11 +100,11 @@ Implements IVisibilityTarget, INotifyPropertyChanged
     Public Sub Save()
         ' SelectedItem is Object, so Tag is looked up at run time. Each item's Tag must equal the
         ' key tested in the constructor, or the next load falls back to index 0.
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey07), cbxLangue.SelectedItem.Tag)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey08), cbxStart.SelectedItem.Tag)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey10), DisplayNotifications)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey11), ShowStatusbar)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey09), CheckVersion)
+        AppSettings.SetSetting(AppSettings.LanguageKey, cbxLangue.SelectedItem.Tag)
+        AppSettings.SetSetting(AppSettings.StartKey, cbxStart.SelectedItem.Tag)
+        AppSettings.SetSetting(AppSettings.DisplayNotificationsKey, DisplayNotifications)
+        AppSettings.SetSetting(AppSettings.ShowStatusbarKey, ShowStatusbar)
+        AppSettings.SetSetting(AppSettings.CheckVersionKey, CheckVersion)
     End Sub
 
     ''' <summary>

@@ -112,12 +112,12 @@ Partial Public NotInheritable Class Table
         Next
         _chronoDisplay = _chronoDisplay
         DtChrono.Interval = CType(unitTimeChrono, TimeSpan)
-        CoeffHauteurRow = CDbl(AppSettings.GetOrAddSetting(AppSettings.NameKey02, 0.2))
+        CoeffHauteurRow = CDbl(AppSettings.GetOrAddSetting(AppSettings.CoeffHauteurRowKey, 0.2))
         Me.BgColors(0) = Color.FromArgb(255, 200, 0, 0)
         Me.BgColors(1) = Color.FromArgb(255, 0, 100, 0)
         Me.BgColors(2) = Color.FromArgb(255, 0, 0, 151)
         Me.BgColors(3) = Color.FromArgb(255, 255, 183, 0)
-        SetPlayerName(CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey06), EncryptedResources.LoadString(-2087662728))), 0)
+        SetPlayerName(CStr(AppSettings.GetOrAddSetting(AppSettings.PlayerNameKey, EncryptedResources.LoadString(-2087662728))), 0)
         For Each aJoueur As Joueur In _players.Skip(1)
             CType(aJoueur.CoteComboBox, Selector).SelectedItem = CStr(BotCote)
             AddHandler CType(aJoueur.CoteComboBox, Selector).SelectionChanged, AddressOf aJoueur.CbxCote_SelectionChanged
@@ -217,21 +217,21 @@ Partial Public NotInheritable Class Table
     End Sub
 
     Public Function GetTableName() As String
-        Return CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey06), EncryptedResources.LoadString(-2087662728)))
+        Return CStr(AppSettings.GetOrAddSetting(AppSettings.PlayerNameKey, EncryptedResources.LoadString(-2087662728)))
     End Function
 
     Public Sub SetTableName(ByVal value As String)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey06), value)
+        AppSettings.SetSetting(AppSettings.PlayerNameKey, value)
         Joueur1.PlayerName = value
         OnPropertyChanged(EncryptedResources.LoadString(-2087662502))
     End Sub
 
     Public Property Points() As Integer
         Get
-            Return CInt(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey01), 40))
+            Return CInt(AppSettings.GetOrAddSetting(AppSettings.PointsKey, 40))
         End Get
         Set(ByVal value As Integer)
-            AppSettings.SetSetting(CStr(AppSettings.SettingKey01), value)
+            AppSettings.SetSetting(AppSettings.PointsKey, value)
             OnPropertyChanged(EncryptedResources.LoadString(-2087662150))
             OnPropertyChanged(EncryptedResources.LoadString(-2087662809))
         End Set
@@ -250,20 +250,20 @@ Partial Public NotInheritable Class Table
 
     Public Property MaxChronoStr() As String
         Get
-            Return CStr(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey05), EncryptedResources.LoadString(-2087662641)))
+            Return CStr(AppSettings.GetOrAddSetting(AppSettings.MaxChronoKey, EncryptedResources.LoadString(-2087662641)))
         End Get
         Set(ByVal value As String)
-            AppSettings.SetSetting(CStr(AppSettings.SettingKey05), value)
+            AppSettings.SetSetting(AppSettings.MaxChronoKey, value)
             OnPropertyChanged(EncryptedResources.LoadString(-2087662519))
         End Set
     End Property
 
     Public Property AvecS() As Boolean
         Get
-            Return CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey02), False))
+            Return CBool(AppSettings.GetOrAddSetting(AppSettings.AvecSKey, False))
         End Get
         Set(ByVal value As Boolean)
-            AppSettings.SetSetting(CStr(AppSettings.SettingKey02), value)
+            AppSettings.SetSetting(AppSettings.AvecSKey, value)
             UpdateSImage(ImgOptionS, value, EncryptedResources.LoadString(-2087662629), EncryptedResources.LoadString(-2087662604), _
             EncryptedResources.LoadString(-2087662719))
             OnPropertyChanged(EncryptedResources.LoadString(-2087665315))
@@ -273,10 +273,10 @@ Partial Public NotInheritable Class Table
 
     Public Property Vidage() As Boolean
         Get
-            Return CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey03), False))
+            Return CBool(AppSettings.GetOrAddSetting(AppSettings.VidageKey, False))
         End Get
         Set(ByVal value As Boolean)
-            AppSettings.SetSetting(CStr(AppSettings.SettingKey03), value)
+            AppSettings.SetSetting(AppSettings.VidageKey, value)
             PlayGrid.ShowTiles = value
             For Each aP As Joueur In _players
                 aP.Vidage = value
@@ -290,7 +290,7 @@ Partial Public NotInheritable Class Table
 
     Public Property NoVidageFirst() As Boolean
         Get
-            Return CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey04), False))
+            Return CBool(AppSettings.GetOrAddSetting(AppSettings.NoVidageFirstKey, False))
         End Get
         Set(ByVal value As Boolean)
             ' Not binds tighter than AndAlso, and OrElse is evaluated last. The flag keeps whether
@@ -299,7 +299,7 @@ Partial Public NotInheritable Class Table
             ' follows Vidage even without a change.
             If value <> NoVidageFirstFlag OrElse Not Vidage AndAlso value <> False Then
                 NoVidageFirstFlag = value AndAlso Vidage
-                AppSettings.SetSetting(CStr(AppSettings.SettingKey04), value)
+                AppSettings.SetSetting(AppSettings.NoVidageFirstKey, value)
                 ' Pending removal and cell labels are active only when both options are on.
                 PlayGrid.HasPendingRemoval = value AndAlso Vidage
                 If value AndAlso Vidage Then
@@ -336,7 +336,7 @@ Partial Public NotInheritable Class Table
         MaxChronoStr = Ch
         ' Initialiser le chrono de la table
         _maxChronoSpan = TimeSpan.Parse(EncryptedResources.LoadString(-2087665356) & Ch)
-        AppSettings.SetSetting(AppSettings.NameKey08, Niveau)
+        AppSettings.SetSetting(AppSettings.BotSpeedKey, Niveau)
     End Sub
 
     Public Function GetRoundIndex() As Integer
@@ -839,10 +839,10 @@ Partial Public NotInheritable Class Table
 
     Public Property BotCote() As Integer
         Get
-            Return CInt(AppSettings.GetOrAddSetting(AppSettings.NameKey07, 3000))
+            Return CInt(AppSettings.GetOrAddSetting(AppSettings.BotCoteKey, 3000))
         End Get
         Set(ByVal value As Integer)
-            AppSettings.SetSetting(AppSettings.NameKey07, value)
+            AppSettings.SetSetting(AppSettings.BotCoteKey, value)
             For Each aP As Joueur In From j In _players.Skip(1) Select j
                 aP.NotifyPropertyChanged(EncryptedResources.LoadString(-2087661497))
             Next
@@ -866,10 +866,10 @@ Partial Public NotInheritable Class Table
 
     Public Property RackGap() As Double
         Get
-            Return CDbl(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey16), 20))
+            Return CDbl(AppSettings.GetOrAddSetting(AppSettings.RackGapKey, 20))
         End Get
         Set(ByVal value As Double)
-            AppSettings.SetSetting(CStr(AppSettings.SettingKey16), value)
+            AppSettings.SetSetting(AppSettings.RackGapKey, value)
         End Set
     End Property
 
@@ -897,7 +897,7 @@ Partial Public NotInheritable Class Table
         ' Stores the chat's share of the left column height. Example: a 120 px chat in a 600 px
         ' column saves 0.2, the default.
         CoeffHauteurRow = TchatTable.ActualHeight / GridLeft.ActualHeight
-        AppSettings.SetSetting(AppSettings.NameKey02, CoeffHauteurRow)
+        AppSettings.SetSetting(AppSettings.CoeffHauteurRowKey, CoeffHauteurRow)
     End Sub
 
     Private Sub RestoreSplitterPosition()
@@ -989,7 +989,7 @@ Partial Public NotInheritable Class Table
     ''' </summary>
     Private Sub PrepareBotTurn()
         If _solver Is Nothing Then _solver = New WordGrid()
-        _robotDelay = TimeSpan.FromSeconds(CInt(AppSettings.GetOrAddSetting(AppSettings.NameKey08, 2)))
+        _robotDelay = TimeSpan.FromSeconds(CInt(AppSettings.GetOrAddSetting(AppSettings.BotSpeedKey, 2)))
     End Sub
 
     Public Sub StartSolver()

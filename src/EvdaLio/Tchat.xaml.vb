@@ -462,10 +462,10 @@ Public NotInheritable Class Tchat
                 End If
                 If Dic_TrsImgs_Smileys.ContainsKey(mt.Value) Then
                     Dim smiley As Image = Dic_TrsImgs_Smileys(mt.Value)
-                    ' SettingKey15 is the key read and written by IsSmileysEnabled and
+                    ' SmileysKey is the key read and written by IsSmileysEnabled and
                     ' SetSmileysEnabled. When it is on, a copy of the image is inlined. Otherwise
                     ' the smiley is shown as text.
-                    If CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey15), Nothing)) Then
+                    If CBool(AppSettings.GetOrAddSetting(AppSettings.SmileysKey, Nothing)) Then
                         Dim uiContainer As New InlineUIContainer
                         Dim Field As New Image
                         With Field
@@ -733,7 +733,7 @@ Public NotInheritable Class Tchat
             Case Key.Escape
 
             Case Else
-                If CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey15), Nothing)) Then
+                If CBool(AppSettings.GetOrAddSetting(AppSettings.SmileysKey, Nothing)) Then
                     Dim parent As DependencyObject = Me.MessageInput.Selection.Start.Parent
                     If TypeOf parent Is Run Then
                         Dim Rn As Run = CType(parent, Run)
@@ -901,11 +901,11 @@ Public NotInheritable Class Tchat
 #Region "Access"
 
     Public Function IsSmileysEnabled() As Boolean
-        Return CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey15), True))
+        Return CBool(AppSettings.GetOrAddSetting(AppSettings.SmileysKey, True))
     End Function
 
     Public Sub SetSmileysEnabled(ByVal useSmileys As Boolean)
-        AppSettings.SetSetting(CStr(AppSettings.SettingKey15), useSmileys)
+        AppSettings.SetSetting(AppSettings.SmileysKey, useSmileys)
     End Sub
 
 #End Region
@@ -1003,7 +1003,7 @@ Public NotInheritable Class Tchat
     Private Sub SmileyChooser()
         Dim img As Image = CType(SmileyComboBox.SelectedItem, Image)
         With Me.MessageInput
-            If CBool(AppSettings.GetOrAddSetting(CStr(AppSettings.SettingKey15), Nothing)) Then
+            If CBool(AppSettings.GetOrAddSetting(AppSettings.SmileysKey, Nothing)) Then
                 TxtTchatSmileyAjout(CType(img.Source, BitmapImage))
             Else
                 .Selection.Text = SmileyTextConteneurZeroKey(img)
