@@ -8,14 +8,14 @@ Public NotInheritable Class AideCommand
 
 #Region "Champs"
 
-    Private moveAide As EvdaLio.Aide
+    Private _aide As EvdaLio.Aide
 
 #End Region
 
 #Region "Constructeurs"
 
     Public Sub New(ByVal aide As EvdaLio.Aide)
-        moveAide = aide
+        _aide = aide
     End Sub
 
 #End Region
@@ -34,7 +34,7 @@ Public NotInheritable Class AideCommand
     Public Sub Execute(ByVal parameter As Object) Implements System.Windows.Input.ICommand.Execute
         ' The command parameter is the page name; a value CStr cannot convert throws
         ' InvalidCastException.
-        moveAide.PushPage(CStr(parameter))
+        _aide.PushPage(CStr(parameter))
     End Sub
 
 #End Region

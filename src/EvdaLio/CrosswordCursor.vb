@@ -23,7 +23,7 @@ Friend NotInheritable Class CrosswordCursor
     Private cursorCol As Integer
     Private insertRow As Integer
     Private insertCol As Integer
-    Private WithEvents T As TextBlock
+    Private WithEvents Glyph As TextBlock
     Private direction As Integer
     Private hostTable As Table
     Private keysSubscribed As Boolean
@@ -35,9 +35,9 @@ Friend NotInheritable Class CrosswordCursor
     Private firstNewPiece As Integer
 
     Public Sub New(ByVal owner As Table)
-        T = New TextBlock()
+        Glyph = New TextBlock()
         hostTable = owner
-        With T
+        With Glyph
             .FontFamily = New FontFamily("")
             .HorizontalAlignment = HorizontalAlignment.Stretch
             .VerticalAlignment = VerticalAlignment.Center
@@ -47,7 +47,7 @@ Friend NotInheritable Class CrosswordCursor
     End Sub
 
     Private Sub PlaceGlyph()
-        With T
+        With Glyph
             .SetValue(Grid.RowProperty, cursorRow)
             .SetValue(Grid.ColumnProperty, cursorCol)
         End With
@@ -61,12 +61,12 @@ Friend NotInheritable Class CrosswordCursor
 
     Public Sub SetDirection(ByVal value As Integer)
         direction = value
-        T.Text = CStr(DirectionGlyphs(value))
+        Glyph.Text = CStr(DirectionGlyphs(value))
     End Sub
 
     Friend Sub AttachToCell(ByVal cell As Rectangle)
         InputBox.Focus()
-        ' Read before Rect is overwritten, so T joins LayoutRoot only on the first attach after a
+        ' Read before Rect is overwritten, so Glyph joins LayoutRoot only on the first attach after a
         ' detach.
         Dim wasDetached As Boolean = IsNothing(Rect)
         Rect = cell
@@ -76,14 +76,14 @@ Friend NotInheritable Class CrosswordCursor
         End With
         SyncInsertPosition()
         If wasDetached Then
-            Board.Grille.Children.Add(T)
+            Board.Grille.Children.Add(Glyph)
         End If
         firstNewPiece = Board.PlacedPieces.Count
     End Sub
 
     Friend Sub DetachGlyph()
-        Board.Grille.Children.Remove(T)
-        ' Clearing Rect makes the next AttachToCell add T again.
+        Board.Grille.Children.Remove(Glyph)
+        ' Clearing Rect makes the next AttachToCell add Glyph again.
         Rect = Nothing
         SetDirection(0)
     End Sub
@@ -124,10 +124,10 @@ Friend NotInheritable Class CrosswordCursor
 
     Private Sub Rect_LayoutUpdated(ByVal sender As Object, ByVal e As EventArgs) Handles Rect.LayoutUpdated
         ' Glyph is three quarters of the cell, e.g. 40 wide gives 30.
-        T.FontSize = Rect.ActualWidth * 0.75
+        Glyph.FontSize = Rect.ActualWidth * 0.75
     End Sub
 
-    Private Sub T_MouseLeftButtonDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs) Handles T.MouseLeftButtonDown
+    Private Sub Glyph_MouseLeftButtonDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs) Handles Glyph.MouseLeftButtonDown
         SetDirection(If(direction <> 0, 0, 1))
     End Sub
 
@@ -237,7 +237,7 @@ Friend NotInheritable Class CrosswordCursor
 
             Case Key.Tab
                 direction = If(direction <> 0, 0, 1)
-                T.Text = CStr(DirectionGlyphs(direction))
+                Glyph.Text = CStr(DirectionGlyphs(direction))
 
             Case Else
                 If e.Key = Key.Escape Then
@@ -282,11 +282,11 @@ Friend NotInheritable Class CrosswordCursor
         End With
     End Sub
 
-    Private Sub Th_GotFocus(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles InputBox.GotFocus
+    Private Sub InputBox_GotFocus(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles InputBox.GotFocus
         SubscribeKeys()
     End Sub
 
-    Private Sub Th_LostFocus(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles InputBox.LostFocus
+    Private Sub InputBox_LostFocus(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles InputBox.LostFocus
         ' Losing focus also removes the glyph and resets the direction to across.
         UnsubscribeKeys()
     End Sub

@@ -3,8 +3,8 @@ Friend NotInheritable Class ErrorMessageTable
 #Region "Champs"
 
     Private ListErreurs As String()
-    Private info As MoveError
-    Private message As String
+    Private _reason As MoveError
+    Private _unknownWord As String
 
 #End Region
 
@@ -31,15 +31,15 @@ Friend NotInheritable Class ErrorMessageTable
     ''' <summary>
     ''' Records why the current play is refused; None clears it.
     ''' </summary>
-    Public Sub fk(ByVal reason As MoveError)
-        info = reason
+    Public Sub SetReason(ByVal reason As MoveError)
+        _reason = reason
     End Sub
 
     ''' <summary>
     ''' Records the word an UnknownWord refusal names.
     ''' </summary>
-    Public Sub fk(ByVal word As String)
-        message = word
+    Public Sub SetUnknownWord(ByVal word As String)
+        _unknownWord = word
     End Sub
 
     ''' <summary>
@@ -47,10 +47,10 @@ Friend NotInheritable Class ErrorMessageTable
     ''' unknown word in the illegal-word text, else the list's text for the reason (Nothing for None).
     ''' </summary>
     Public Function GetPassText() As String
-        If info = MoveError.UnknownWord Then
-            Return String.Format(My.Resources.Strings.ErrorGameIllegalWord, message)
+        If _reason = MoveError.UnknownWord Then
+            Return String.Format(My.Resources.Strings.ErrorGameIllegalWord, _unknownWord)
         End If
-        Return ListErreurs(info)
+        Return ListErreurs(_reason)
     End Function
 
 #End Region

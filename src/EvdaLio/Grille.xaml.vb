@@ -41,7 +41,7 @@ Partial Public NotInheritable Class Grille
     Friend BonusCounts(3) As Integer
     Friend PendingText As String
     '
-    Friend WithEvents Th As New TextBox
+    Friend WithEvents InputBox As New TextBox
     Friend PendingWord As String
     Friend WordsFormed As New List(Of String)
     Private _scoredCells As New List(Of CellPosition)
@@ -118,7 +118,7 @@ Partial Public NotInheritable Class Grille
 
     ''' <summary>
     ''' Loaded can fire again when the control re-enters the tree. Without this removal, the handler
-    ''' would build a second controller and add Th again although it already has a parent.
+    ''' would build a second controller and add InputBox again although it already has a parent.
     ''' </summary>
     Private Sub Grille_Loaded(ByVal p_sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Controller = New CrosswordCursor(GameTable)
@@ -130,10 +130,10 @@ Partial Public NotInheritable Class Grille
         End Try
 
         '
-        Th.SetValue(Canvas.ZIndexProperty, -200)
-        Grille.Children.Add(Th)
+        InputBox.SetValue(Canvas.ZIndexProperty, -200)
+        Grille.Children.Add(InputBox)
         Controller.Board = Me
-        Controller.SetInputBox(Th)
+        Controller.SetInputBox(InputBox)
         RemoveHandler Me.Loaded, AddressOf Me.Grille_Loaded
     End Sub
 
@@ -607,7 +607,7 @@ Partial Public NotInheritable Class Grille
             FillLabelCells(EncryptedResources.LoadString(-2087661306))
         End If
         '
-        UiHelpers.SharedInstance.fk(p_etatMachine)
+        UiHelpers.SharedInstance.SetReason(p_etatMachine)
         ' When pieces remain and the next player is not _firstClickedPlayer, the game ends and
         ' AdvanceTurn waits for the tiles to fade back. Otherwise the tiles return and the turn
         ' advances at once.
@@ -761,7 +761,7 @@ Partial Public NotInheritable Class Grille
             FillLabelCells(Nothing)
         End If
         '
-        UiHelpers.SharedInstance.fk(MoveError.None)
+        UiHelpers.SharedInstance.SetReason(MoveError.None)
         '
         If PlacedPieces.Count < 2 Then
             SubmitTurn(MoveError.TooFewPieces)
@@ -878,7 +878,7 @@ Partial Public NotInheritable Class Grille
                 ' Words are looked up in lower case, and the first unknown one is reported in
                 ' upper case.
                 If Not Lobby.Bank.Contains(mot.ToLower) Then
-                    UiHelpers.SharedInstance.fk(mot.ToUpper)
+                    UiHelpers.SharedInstance.SetUnknownWord(mot.ToUpper)
                     SubmitTurn(MoveError.UnknownWord)
                     Return
                 End If

@@ -123,7 +123,7 @@ Public NotInheritable Class Lobby
     ''' <summary>
     ''' Whether the player is at the game: the lobby or one of its controls has the focus.
     ''' </summary>
-    Public Function ReadFlag() As Boolean
+    Public Function HasFocus() As Boolean
         Return _hasFocus
     End Function
 

@@ -719,7 +719,7 @@ Partial Public NotInheritable Class Table
         End If
         ' The warning sound starts at exactly 10 seconds left.
         If _chronoRemaining.TotalSeconds = 10 Then
-            If Actif OrElse Lobby.Current.ReadFlag() Then
+            If Actif OrElse Lobby.Current.HasFocus() Then
                 UiHelpers.RestartMedia(Lobby.Current.SndChrono)
             End If
         End If

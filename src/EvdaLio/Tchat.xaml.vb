@@ -306,7 +306,7 @@ Public NotInheritable Class Tchat
 
     Protected Sub AppendText( _
                                   ByVal texte As String, _
-                                  ByVal SmBds As Boolean, _
+                                  ByVal parseSmileys As Boolean, _
                                   ByVal CouleurDeTexte As SolidColorBrush, _
                                   ByVal PoidsDePolice As FontWeight, _
                                   ByVal Italique As Boolean, _
@@ -314,7 +314,7 @@ Public NotInheritable Class Tchat
                                   )
 
         ' The text is trimmed before parsing, so match positions refer to the trimmed string.
-        AppendInlines(StringToLstInline(texte.Trim, SmBds, CouleurDeTexte, PoidsDePolice, Italique, Souligner))
+        AppendInlines(StringToLstInline(texte.Trim, parseSmileys, CouleurDeTexte, PoidsDePolice, Italique, Souligner))
 
     End Sub
 
@@ -348,7 +348,7 @@ Public NotInheritable Class Tchat
 
     Public Sub AppendMessage( _
                              ByVal texte As String, _
-                             ByVal SmBds As Boolean, _
+                             ByVal parseSmileys As Boolean, _
                              ByVal CouleurDeTexte As SolidColorBrush, _
                              ByVal PoidsDePolice As FontWeight, _
                              ByVal Italique As Boolean, _
@@ -360,7 +360,7 @@ Public NotInheritable Class Tchat
         ' here is paired with one AddHandler. Adding without removing first would make the handler
         ' run twice per change.
         RemoveHandler Me.txtPos.TextChanged, AddressOf txtPos_TextChanged
-        Me.AppendText(texte, SmBds, CouleurDeTexte, PoidsDePolice, Italique, Souligner)
+        Me.AppendText(texte, parseSmileys, CouleurDeTexte, PoidsDePolice, Italique, Souligner)
         Me.PreSortieDeBoucleTchat()
         AddHandler Me.txtPos.TextChanged, AddressOf txtPos_TextChanged
     End Sub
@@ -397,16 +397,15 @@ Public NotInheritable Class Tchat
     Public Sub AppendStyled( _
                                 ByVal texte As String, _
                                 ByVal Exterieur As Boolean, _
-                                ByVal SConnt As Boolean, _
-                                ByVal CheckSuck As Boolean, _
+                                ByVal bold As Boolean, _
+                                ByVal underline As Boolean, _
                                 ByVal CouleurDeTexte As SolidColorBrush _
                                 )
         If CouleurDeTexte Is Nothing Then
             CouleurDeTexte = BrushPalette.HighlightBrush
         End If
-        ' Exterieur switches smiley and link parsing, SConnt selects bold and CheckSuck selects
-        ' underline. A Nothing colour falls back to HighlightBrush.
-        AppendMessage(texte, Exterieur, CouleurDeTexte, If(SConnt, FontWeights.Bold, FontWeights.Normal), False, CheckSuck)
+        ' Exterieur switches smiley and link parsing. A Nothing colour falls back to HighlightBrush.
+        AppendMessage(texte, Exterieur, CouleurDeTexte, If(bold, FontWeights.Bold, FontWeights.Normal), False, underline)
     End Sub
 
     Public Sub InlineAjoutCore(ByVal texte As String, ByVal emetteur As String)
@@ -423,8 +422,8 @@ Public NotInheritable Class Tchat
         End If
     End Sub
 
-    Public Sub AppendNotice(ByVal texte As String, ByVal SmBds As Boolean)
-        AppendMessage(texte, SmBds, BrushPalette.BorderBrush, FontWeights.Normal, False, False)
+    Public Sub AppendNotice(ByVal texte As String, ByVal parseSmileys As Boolean)
+        AppendMessage(texte, parseSmileys, BrushPalette.BorderBrush, FontWeights.Normal, False, False)
     End Sub
 
     Public Sub FocusInput()
@@ -442,12 +441,12 @@ Public NotInheritable Class Tchat
     ''' Walks the matches in order. pos always marks the first character not yet turned into an
     ''' inline, and the text between matches becomes plain Runs. For example, with a 6-character
     ''' text and one match at index 2, length 2, the result is Run(0–1), the match inline, then pos
-    ''' = 4 and Run(4–5) at the end. With SmBds False or no matches, the whole text is one Run.
+    ''' = 4 and Run(4–5) at the end. With parseSmileys False or no matches, the whole text is one Run.
     ''' Empty text gives no inlines.
     ''' </summary>
     Private Function StringToLstInline( _
                                        ByVal texte As String, _
-                                       ByVal SmBds As Boolean, _
+                                       ByVal parseSmileys As Boolean, _
                                        ByVal CouleurDeTexte As SolidColorBrush, _
                                        ByVal PoidsDePolice As FontWeight, _
                                        ByVal Italique As Boolean, _
@@ -455,7 +454,7 @@ Public NotInheritable Class Tchat
                                        ) As List(Of Inline)
         Dim Inls As New List(Of Inline)
         Dim pos As Integer = 0
-        If SmBds Then
+        If parseSmileys Then
             For Each mt As Match In RegexTrsImgs_Smileys.Matches(texte)
                 If mt.Index > pos Then
                     Inls.Add(InlineChanger(texte.Substring(pos, mt.Index - pos), CouleurDeTexte, PoidsDePolice, Italique, Souligner))
@@ -915,7 +914,7 @@ Public NotInheritable Class Tchat
     ''' <summary>
     ''' The regexes and dictionaries are Shared, so one call serves every instance.
     ''' RegexTrsImgs_Smileys and RegexTrsImgs_SmileysSuff stay Nothing until this runs.
-    ''' StringToLstInline with SmBds True and the smiley check in txtMessage_KeyUp both need them.
+    ''' StringToLstInline with parseSmileys True and the smiley check in txtMessage_KeyUp both need them.
     ''' </summary>
     Public Shared Sub InitializePatterns()
         Dim prefix As String = "(?:_o/_|<3|\(.\)_\(.\)|"
@@ -1031,16 +1030,16 @@ Public NotInheritable Class Tchat
             SmileyChooser()
             ' Tells the next PopupClosed to close the drop-down and return focus to the input. The
             ' flag is reset there.
-            ClosedFrancal = True
+            _closeDropDownPending = True
             e.Handled = True
         End If
     End Sub
 
-    Private ClosedFrancal As Object = False
+    Private _closeDropDownPending As Boolean
     Private Sub PopupClosed(ByVal sender As Object, ByVal e As EventArgs)
-        If CBool(ClosedFrancal) Then
+        If _closeDropDownPending Then
             SmileyComboBox.IsDropDownOpen = False
-            ClosedFrancal = False
+            _closeDropDownPending = False
             Dispatcher.BeginInvoke(New Action(Sub() UiHelpers.FocusAndMoveCaretToEnd(Me.MessageInput)))
         End If
     End Sub
