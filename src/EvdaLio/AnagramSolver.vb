@@ -17,7 +17,7 @@ Public NotInheritable Class AnagramSolver
     ''' Each letter of word consumes one letter of letters: "AB" in "ABC" is True, "AA" in "A" and
     ''' "ABD" in "ABC" are False.
     ''' </summary>
-    Public Shared Function ContainsLetters(ByVal word As String, ByVal letters As String) As Object
+    Public Shared Function ContainsLetters(ByVal word As String, ByVal letters As String) As Boolean
         Dim remaining As Integer = letters.Length
         Dim i As Integer
         For i = 0 To word.Length - 1

@@ -27,8 +27,6 @@ Partial Public NotInheritable Class App
 			ScaleFactor = If(params.ContainsKey("g"), CDbl(params("g")) / 100.0, 1.0)
 		End If
 
-		params = Nothing
-
 		Difficulty = CInt(AppSettings.GetOrAddSetting(AppSettings.DifficultyKey, 1))
 
 		'Pour la transformation de la barre de temps
@@ -61,7 +59,7 @@ Partial Public NotInheritable Class App
 			Dim errorMsg As String = e.ExceptionObject.Message + e.ExceptionObject.StackTrace
 			' Double quotes become single ones so the text cannot close the script string literal
 			' below.
-			errorMsg = errorMsg.Replace(CChar("" + ChrW(34) + ""), CChar("'")).Replace("" + ChrW(13) + ChrW(10) + "", "<br/>")
+			errorMsg = errorMsg.Replace(""""c, "'"c).Replace(vbCrLf, "<br/>")
 
 			HtmlPage.Window.Eval("throw new Error(""Unhandled Error in Silverlight Application " + errorMsg + """);")
 		Catch

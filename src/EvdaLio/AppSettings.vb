@@ -84,7 +84,7 @@ Public NotInheritable Class AppSettings
     ''' Stores defaultValue only if the key is absent; the value read is discarded.
     ''' </summary>
     Public Shared Sub EnsureSetting(ByVal key As String, ByVal defaultValue As Object)
-        Dim current As Object = GetOrAddSetting(key, defaultValue)
+        GetOrAddSetting(key, defaultValue)
     End Sub
 
     Public Shared Sub RemoveSetting(ByVal key As String)

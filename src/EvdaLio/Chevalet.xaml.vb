@@ -196,7 +196,6 @@ Partial Public NotInheritable Class Chevalet
 		Slots(_Tuille.GetColumn()) = Nothing
 		DragHandler_Piece_Destroyed(_Tuille)
 		Chevalet.Children.Remove(_Tuille)
-		_Tuille = Nothing
 		nombreDeCasesLibres += 1
 	End Sub
 
@@ -265,7 +264,6 @@ Partial Public NotInheritable Class Chevalet
 			Else
 				'Message au Plateau pour qu'il prenne le relais
 				If Board.PlayGrid.TryPlacePiece(.Lettre, X, Y, False, True) Then
-					Dim IndexCase As Integer = .GetColumn()
 					RemovePiece(Sender)
 				Else
 					'la case sur la table est déjà prise
@@ -420,8 +418,8 @@ Partial Public NotInheritable Class Chevalet
 	''' Empties the caller's list and returns its items in random order as one string. Pool must not
 	''' be empty.
 	''' </summary>
-	Private Function ShufflePools(Pool As List(Of String)) As Object
-		Dim ListeEnString As Object = String.Empty
+	Private Function ShufflePools(Pool As List(Of String)) As String
+		Dim ListeEnString As String = String.Empty
 		Dim n As Integer = Pool.Count
 		Do
 			Dim k As Integer = generateur.[Next](n)
@@ -491,10 +489,10 @@ Partial Public NotInheritable Class Chevalet
 		End If
 
 		For Index = 1 To NombreAAjouter
-			Dim rj = CDbl(generateur.[Next](VowelBag.Count))
-			Dim ImageAsciiAAjouter As KeyValuePair(Of String, Byte) = VowelCodes.ElementAt(CInt(VowelBag(CInt(rj))))
+			Dim rj As Integer = generateur.Next(VowelBag.Count)
+			Dim ImageAsciiAAjouter As KeyValuePair(Of String, Byte) = VowelCodes.ElementAt(VowelBag(rj))
 			Dim LettreAAjouter As String = ImageAsciiAAjouter.Key
-			VowelBag.RemoveAt(CInt(rj))
+			VowelBag.RemoveAt(rj)
 			ListeNouvellesLettres.Add(LettreAAjouter)
 			RemainingCounts(LettreAAjouter) -= 1
 		Next
@@ -502,12 +500,12 @@ Partial Public NotInheritable Class Chevalet
 		'Ajout de (NombreDeCasesLibres - voyellesAjoutées) consonnes
 		Dim nombreDeCases As Integer = Math.Min(nombreDeCasesLibres - NombreAAjouter, ConsonantBag.Count)
 		For Index = 1 To nombreDeCases
-			Dim rj As Double
+			Dim rj As Integer
 			Dim ImageAsciiAAjouter As KeyValuePair(Of String, Byte)
 			Dim LettreAAjouter As String
 			Do
-				rj = CDbl(generateur.[Next](ConsonantBag.Count))
-				ImageAsciiAAjouter = ConsonantCodes.ElementAt(CInt(ConsonantBag(CInt(rj))))
+				rj = generateur.Next(ConsonantBag.Count)
+				ImageAsciiAAjouter = ConsonantCodes.ElementAt(ConsonantBag(rj))
 				LettreAAjouter = ImageAsciiAAjouter.Key
 				' While more than 50 tiles remain, a listed letter is accepted at once if none is
 				' held or drawn yet. After that, each pick of one is kept with a one-in-ten chance
@@ -525,7 +523,7 @@ Partial Public NotInheritable Class Chevalet
 					Exit Do
 				End If
 			Loop
-			ConsonantBag.RemoveAt(CInt(rj))
+			ConsonantBag.RemoveAt(rj)
 			ListeNouvellesLettres.Add(LettreAAjouter)
 			RemainingCounts(LettreAAjouter) -= 1
 		Next

@@ -325,7 +325,6 @@ Partial Public NotInheritable Class Grille
     Private Sub OnLabelFadeCompleted(ByVal sender As Object, ByVal e As EventArgs)
         Dim sb As Storyboard = sender
         RemoveHandler sb.Completed, AddressOf Me.OnLabelFadeCompleted
-        sb = Nothing
         Me.RemoveCellLabels()
     End Sub
 

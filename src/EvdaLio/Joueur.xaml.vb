@@ -67,7 +67,7 @@ Partial Public NotInheritable Class Joueur
     'Particularité ici, c'est le faite qu'il s'agit d'un userControl. 
     Public GameTable As Table
 
-    Private _playerName As Object = String.Empty
+    Private _playerName As String = String.Empty
     Property PlayerName As String
         Get
             Return _playerName

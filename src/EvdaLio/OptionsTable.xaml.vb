@@ -154,10 +154,10 @@ Implements IVisibilityTarget, INotifyPropertyChanged
             NotifyPropertyChanged("NoVidageFirstEnabled")
         End Set
     End Property
-    Private _novidagefirst As Object
+    Private _novidagefirst As Boolean
     Public Property NoVidageFirst As Boolean
         Get
-            Return CBool(_novidagefirst)
+            Return _novidagefirst
         End Get
         Set(ByVal value As Boolean)
             _novidagefirst = value

@@ -79,9 +79,9 @@ Public NotInheritable Class Placement
     Public Shared CellBonuses As Byte(,) = New Byte(12, 12) {}
     Public Shared ProbabilityGrid As Double(,) = New Double(8, 8) {}
     ''' <summary>
-    ''' Holds 0! to 7!. It is declared As Object, so Factorielle(j) is a late-bound index.
+    ''' Holds 0! to 7!.
     ''' </summary>
-    Private Shared Factorielle As Object = New Integer() {1, 1, 2, 6, 24, 120, 720, 5040}
+    Private Shared Factorielle As Integer() = New Integer() {1, 1, 2, 6, 24, 120, 720, 5040}
     Private Shared LettersSingleton As New Dictionary(Of Char, LetterCount)
 
 #End Region
@@ -155,12 +155,10 @@ Public NotInheritable Class Placement
     Public Overrides Function ToString() As String
         With Me
             Dim sx As String = String.Empty
-            With Me
-                If .HasBonus Then sx &= EncryptedResources.LoadString(-2087662311)
-                If .IsBingo Then sx &= EncryptedResources.LoadString(-2087661226)
-                If .TouchesEndEdge Then sx &= EncryptedResources.LoadString(-2087661234)
-                If .IsBlocked AndAlso Not .HasBonus Then sx &= EncryptedResources.LoadString(-2087662303)
-            End With
+            If .HasBonus Then sx &= EncryptedResources.LoadString(-2087662311)
+            If .IsBingo Then sx &= EncryptedResources.LoadString(-2087661226)
+            If .TouchesEndEdge Then sx &= EncryptedResources.LoadString(-2087661234)
+            If .IsBlocked AndAlso Not .HasBonus Then sx &= EncryptedResources.LoadString(-2087662303)
             ' Row and column are shown 1-based.
             Return String.Format(
                 CultureInfo.InvariantCulture,
@@ -341,7 +339,7 @@ Public NotInheritable Class Placement
                 ' ProbMot(j, i) is the binomial coefficient C(i, j). Example: ProbMot(2, 5) = 5 ×
                 ' 4 / 2 = 10. Once j exceeds i, a zero factor enters the product, so those entries
                 ' are 0.
-                ProbMot(j, i) = CDbl(Produit / Factorielle(j))
+                ProbMot(j, i) = Produit / Factorielle(j)
             Next
         Next
     End Sub
@@ -1313,8 +1311,7 @@ Public NotInheritable Class Placement
     ''' Applies only to placements without a bonus. It reads HorizontalMax, VerticalMax and the
     ''' prefix and suffix scores, so it must run after ComputeCrossScore and ComputeWordBonus.
     ''' </summary>
-    Public Function ComputeFinalScore(ByVal baseScore As Object) As Double
-        Dim value As Double = CDbl(baseScore)
+    Public Function ComputeFinalScore(ByVal value As Double) As Double
         If value <> 0 Then
             With Me
                 If Not .HasBonus Then

@@ -25,7 +25,7 @@ Partial Public NotInheritable Class Table
     ''' Contient le delai (toujours 1 sec) entre deux ticks du timer
     ''' </summary>
     ''' <remarks></remarks>
-    Private unitTimeChrono As Object = New TimeSpan(0, 0, 1)
+    Private unitTimeChrono As New TimeSpan(0, 0, 1)
     Private mStarted As Boolean
     ''' <summary>
     ''' Indique si le vidage est active
@@ -94,7 +94,6 @@ Partial Public NotInheritable Class Table
         If Not Lobby.IsRobotDictReady() Then
             TchatTable.AppendStyled(My.Resources.Strings.RobotDictLoading, False, False, False, Nothing)
         End If
-        _isInitialized = _isInitialized
         PlayGrid.GameTable = Me
         Rack.Board = Me
         Rack.SetValue(Grid.ColumnSpanProperty, 2)
@@ -110,8 +109,7 @@ Partial Public NotInheritable Class Table
             ' Seats 1 to 3 get the looked-up label followed by their seat number.
             CType(Me._players(i).RobotCheckBox, ContentControl).Content = EncryptedResources.LoadString(-2087661087) & i
         Next
-        _chronoDisplay = _chronoDisplay
-        DtChrono.Interval = CType(unitTimeChrono, TimeSpan)
+        DtChrono.Interval = unitTimeChrono
         CoeffHauteurRow = CDbl(AppSettings.GetOrAddSetting(AppSettings.CoeffHauteurRowKey, 0.2))
         Me.BgColors(0) = Color.FromArgb(255, 200, 0, 0)
         Me.BgColors(1) = Color.FromArgb(255, 0, 100, 0)
@@ -676,13 +674,13 @@ Partial Public NotInheritable Class Table
         Next
     End Sub
 
-    Protected Function GetChronoRunning() As Object
+    Protected Function GetChronoRunning() As Boolean
         Return _chronoRunning
     End Function
 
-    Protected Sub SetChronoRunning(ByVal value As Object)
-        _chronoRunning = CBool(value)
-        If CBool(value) Then
+    Protected Sub SetChronoRunning(ByVal value As Boolean)
+        _chronoRunning = value
+        If value Then
             DtChrono.Start()
         Else
             Lobby.Current.SndChrono.Stop()
@@ -694,7 +692,7 @@ Partial Public NotInheritable Class Table
         SyncLock _timerLock
             ' Only the decrement is done under _timerLock; the display and the checks that follow
             ' read the updated value.
-            _chronoRemaining = _chronoRemaining - CType(unitTimeChrono, TimeSpan)
+            _chronoRemaining = _chronoRemaining - unitTimeChrono
         End SyncLock
         ' TimeSpan.ToString() gives "hh:mm:ss"; Substring(3) drops the hours. Example: "00:01:30"
         ' is shown as "01:30".

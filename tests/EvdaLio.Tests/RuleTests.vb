@@ -20,7 +20,7 @@ Public Class RuleTests
     <InlineData("aa", "a", False)>
     <InlineData("abd", "abc", False)>
     Public Sub ContainsLettersUsesEachLetterOnce(ByVal word As String, ByVal letters As String, ByVal expected As Boolean)
-        Assert.Equal(expected, CBool(AnagramSolver.ContainsLetters(word, letters)))
+        Assert.Equal(expected, AnagramSolver.ContainsLetters(word, letters))
     End Sub
 
     ''' <summary>
