@@ -11,19 +11,19 @@ Module UiHelpers
 
     Friend SharedInstance As New ErrorMessageTable
 
-    Public Function GetFirstElementValue(ByVal os As XDocument, ByVal ma As String) As String
-        Return os.Descendants(ma).First.Value.Trim
+    Public Function GetFirstElementValue(ByVal doc As XDocument, ByVal name As String) As String
+        Return doc.Descendants(name).First.Value.Trim
     End Function
 
     ''' <summary>
-    ''' Stops at the first character not below b, so a must be sorted ascending; e.g. "ACE" searched
-    ''' for 'B' gives -1 on reaching 'C'.
+    ''' Stops at the first character not below letter, so letters must be sorted ascending; e.g. "ACE"
+    ''' searched for 'B' gives -1 on reaching 'C'.
     ''' </summary>
-    Public Function FindCharIndexInBuilder(ByVal a As StringBuilder,
-                      ByVal b As Char) As Integer
-        For i = 0 To a.Length - 1
-            If a(i) >= b Then
-                If a(i) > b Then
+    Public Function FindCharIndexInBuilder(ByVal letters As StringBuilder,
+                      ByVal letter As Char) As Integer
+        For i = 0 To letters.Length - 1
+            If letters(i) >= letter Then
+                If letters(i) > letter Then
                     Return -1
                 Else
                     Return i
@@ -36,11 +36,11 @@ Module UiHelpers
     ''' <summary>
     ''' Same rule as above for arrays: ascending order required, -1 when absent.
     ''' </summary>
-    Public Function FindCharIndexInArray(ByVal a() As Char,
-                      ByVal b As Char) As Integer
-        For i = 0 To a.Length - 1
-            If a(i) >= b Then
-                If a(i) > b Then
+    Public Function FindCharIndexInArray(ByVal letters() As Char,
+                      ByVal letter As Char) As Integer
+        For i = 0 To letters.Length - 1
+            If letters(i) >= letter Then
+                If letters(i) > letter Then
                     Return -1
                 Else
                     Return i
@@ -51,41 +51,39 @@ Module UiHelpers
     End Function
 
     ' gère le cas String.Empty
-    Public Function ParseIntOrZero(ByVal a As String) As Integer
+    Public Function ParseIntOrZero(ByVal text As String) As Integer
         ' The string is converted implicitly, so non-numeric text throws instead of returning 0.
-        Return If(a <> String.Empty, a, 0)
+        Return If(text <> String.Empty, text, 0)
     End Function
 
-    Public Sub RestartMedia(ByVal vand As MediaElement)
-        vand.Position = New TimeSpan
-        vand.Play()
+    Public Sub RestartMedia(ByVal media As MediaElement)
+        media.Position = New TimeSpan
+        media.Play()
     End Sub
 
     ' retourne la position d'un point par rapport à (0;0) d'un autre
-    Public Function GetOriginOffset(ByVal a As FrameworkElement,
-                      ByVal b As FrameworkElement) As Point
-        Dim p As GeneralTransform = a.TransformToVisual(b)
-        Dim point__1 As New Point(0, 0)
-        Return p.Transform(point__1)
+    Public Function GetOriginOffset(ByVal element As FrameworkElement,
+                      ByVal origin As FrameworkElement) As Point
+        Return element.TransformToVisual(origin).Transform(New Point(0, 0))
     End Function
 
 #Region "lego"
-    Public Function BrushFromHex(ByVal cou As String) As SolidColorBrush
-        Return New SolidColorBrush(ColorFromHex(cou))
+    Public Function BrushFromHex(ByVal hex As String) As SolidColorBrush
+        Return New SolidColorBrush(ColorFromHex(hex))
     End Function
 
-    Public Function ColorFromHex(ByVal cou As String) As Color
+    Public Function ColorFromHex(ByVal hex As String) As Color
         ' Expects "#RRGGBB": index 0 is skipped and alpha is always 255, e.g. "#FF8000" gives
         ' 255,128,0. Shorter input throws.
-        Const va As Integer =
+        Const styles As Integer =
                 NumberStyles.AllowLeadingWhite Or
                 NumberStyles.AllowTrailingWhite Or
                 NumberStyles.AllowHexSpecifier
 
         Return Color.FromArgb(255,
-                              Byte.Parse(cou.Substring(1, 2), va),
-                              Byte.Parse(cou.Substring(3, 2), va),
-                              Byte.Parse(cou.Substring(5, 2), va))
+                              Byte.Parse(hex.Substring(1, 2), styles),
+                              Byte.Parse(hex.Substring(3, 2), styles),
+                              Byte.Parse(hex.Substring(5, 2), styles))
     End Function
 #End Region
 
@@ -132,9 +130,9 @@ Module UiHelpers
     End Function
 
 
-    Public Function EvaluateScript(ByVal scr As String) As Object
+    Public Function EvaluateScript(ByVal script As String) As Object
         If App.HasQueryOverrides Then
-            Return System.Windows.Browser.HtmlPage.Window.Eval("(" & scr & ")")
+            Return System.Windows.Browser.HtmlPage.Window.Eval("(" & script & ")")
         Else
             Return Nothing
         End If

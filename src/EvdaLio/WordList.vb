@@ -6,10 +6,10 @@ Imports System.Windows.Input
 ''' </summary>
 Public NotInheritable Class WordItem
 
-    Public Sub New(ByVal m As String,
-                  Optional ByVal curme As Cursor = Nothing)
-        Word = m
-        Curs = curme
+    Public Sub New(ByVal mot As String,
+                  Optional ByVal curseur As Cursor = Nothing)
+        Word = mot
+        Curs = curseur
     End Sub
 
     Public Property Word() As String
@@ -18,7 +18,7 @@ Public NotInheritable Class WordItem
     ''' <summary>
     ''' Bound lists without an item template display this text, so Word is what the user sees.
     ''' </summary>
-    Public Overrides Function toString() As String
+    Public Overrides Function ToString() As String
         Return Word
     End Function
 End Class
