@@ -15,13 +15,13 @@ Friend NotInheritable Class ErrorMessageTable
         ListErreurs = New String(10) {}
 
         ' Les erreurs
-        ListErreurs(4) = My.Resources.Strings.ErrorGameTextLength
-        ListErreurs(5) = My.Resources.Strings.ErrorGameWordAlignment
-        ListErreurs(6) = My.Resources.Strings.ErrorGameStartPosition
-        ListErreurs(7) = My.Resources.Strings.ErrorGameSplittedWord
-        ListErreurs(8) = My.Resources.Strings.ErrorGameNoContact
+        ListErreurs(MoveError.TooFewPieces) = My.Resources.Strings.ErrorGameTextLength
+        ListErreurs(MoveError.NotInLine) = My.Resources.Strings.ErrorGameWordAlignment
+        ListErreurs(MoveError.CenterNotCovered) = My.Resources.Strings.ErrorGameStartPosition
+        ListErreurs(MoveError.WordHasGap) = My.Resources.Strings.ErrorGameSplittedWord
+        ListErreurs(MoveError.NotConnected) = My.Resources.Strings.ErrorGameNoContact
         ListErreurs(9) = My.Resources.Strings.ErrorGameTimeOut
-        ListErreurs(10) = My.Resources.Strings.ErrorGamePlural
+        ListErreurs(MoveError.InvalidCrossWord) = My.Resources.Strings.ErrorGamePlural
     End Sub
 
 #End Region
