@@ -1,4 +1,4 @@
-' C2-C16: each job through frmMain as the program starts it, with the stand-ins running. A command to
+' Each job through frmMain as the program starts it, with the stand-ins running. A command to
 ' the page is silverlightControlHost's title with OOExec invoked (App.Sent); the page's calls are frmMain's
 ' public methods, called as the page does through window.external.
 <Collection("App")>
@@ -10,7 +10,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C2_HomeButton_LoadsTheHomePageInTheCurrentLanguage()
+    Public Sub HomeButton_LoadsTheHomePageInTheCurrentLanguage()
         App.Do(Sub(f) f.LoadSalle("salon1"))
         Settings.Language = "en"
         App.Click(App.Frm.btnAccueil)
@@ -19,7 +19,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C3_ReloadButton_SendsReloadAtHome_ReloadsTheRoomInARoom()
+    Public Sub ReloadButton_SendsReloadAtHome_ReloadsTheRoomInARoom()
         App.Do(Sub(f) f.GoHome())
         Assert.Equal("Reload", App.Sent(Sub(f) App.Click(f.btnActualiser)))
         App.Do(Sub(f) f.LoadSalle("salon1"))
@@ -30,13 +30,13 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C4_HelpButtonAndF1_SendShowHelp()
+    Public Sub HelpButtonAndF1_SendShowHelp()
         Assert.Equal("ShowHelp", App.Sent(Sub(f) App.Click(f.btnAide)))
         Assert.Equal("ShowHelp", App.Sent(Sub(f) f.PreProcessMessage(Key(f, Keys.F1))))
     End Sub
 
     <Fact>
-    Public Sub C5_OptionsButton_SendsShowOptions_NotWhileThePageShowsThem()
+    Public Sub OptionsButton_SendsShowOptions_NotWhileThePageShowsThem()
         App.Do(Sub(f) f.EnableOptions(False))
         Assert.Null(App.Sent(Sub(f) App.Click(f.btnOptions)))
         App.Do(Sub(f) f.EnableOptions(True))
@@ -44,7 +44,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C6_HideButton_HidesToTheTrayWithAOneTimeBalloon_IconClickBringsTheWindowBack()
+    Public Sub HideButton_HidesToTheTrayWithAOneTimeBalloon_IconClickBringsTheWindowBack()
         App.Do(Sub(f) f.WriteSetting("DisplayNotifications", False))
         Settings.TrayIconWarningOK = False
         App.Click(App.Frm.btnMasquer)
@@ -62,7 +62,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C7_Sound_MuteListSliderAndThePagesCalls()
+    Public Sub Sound_MuteListSliderAndThePagesCalls()
         App.Do(Sub(f) f.SetSoundFromClient(60))
         Assert.Equal("SetVol¤-60", App.Sent(Sub(f) f.splitSound.PerformButtonClick()))
         Assert.False(Settings.SoundOn)
@@ -84,7 +84,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C8_Zoom_ListSliderAndThePagesCalls()
+    Public Sub Zoom_ListSliderAndThePagesCalls()
         Assert.Equal("SetZoom¤1100", App.Sent(Sub(f) f.dropZoom.DropDownItems(10).PerformClick()))
         Assert.Equal(1.1, Settings.ZoomFactor, 3)
         Assert.Equal("SetZoom¤1150", App.Sent(Sub(f) Scroll(f.trbZoom, 1150)))
@@ -102,7 +102,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C9_ShowBrowser_SendsThePlayerCount_FetchedAtMostEveryFiveMinutes()
+    Public Sub ShowBrowser_SendsThePlayerCount_FetchedAtMostEveryFiveMinutes()
         App.Do(Sub(f) f.GoHome())
         App.Sent(Sub(f) f.ShowBrowser())
         App.Until(Function() App.Frm.Browser.Document.GetElementById("silverlightControlHost").GetAttribute("title") = "UpdatePlayerCount¤12")
@@ -110,7 +110,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C10_WordCheck_EnterSendsTheWord_AnswerMarksIt_LeavingResets_F3Focuses()
+    Public Sub WordCheck_EnterSendsTheWord_AnswerMarksIt_LeavingResets_F3Focuses()
         App.Do(Sub(f) f.RoomEntered("fr"))
         Assert.Equal("CheckWord¤chat", App.Sent(Sub(f) Enter(f, "Chat")))
         App.Do(
@@ -129,14 +129,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C11_GetDef_AsksTheDictionaryAndSendsTheDefinition()
+    Public Sub GetDef_AsksTheDictionaryAndSendsTheDefinition()
         App.Do(Sub(f) f.RoomEntered("fr"))
         Assert.Equal("GetDef¤chat¤Petit mammifère carnivore domestique, au pelage doux, qui miaule.", App.Sent(Sub(f) f.GetDef("chat"), True))
         Assert.Equal("GetDef¤inconnu¤-1", App.Sent(Sub(f) f.GetDef("inconnu"), True))
     End Sub
 
     <Fact>
-    Public Sub C12_SettingsFromThePage_ReadWrite_LanguageNotificationsStatusbar()
+    Public Sub SettingsFromThePage_ReadWrite_LanguageNotificationsStatusbar()
         Assert.Equal(Settings.Volume, App.Do(Function(f) f.ReadSetting("Volume")))
         Assert.Null(App.Do(Function(f) f.ReadSetting("NoSuchSetting")))
         App.Do(Sub(f) f.GoHome())
@@ -157,7 +157,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C13_Notifications_IconAndBalloonsWhileNotFocused()
+    Public Sub Notifications_IconAndBalloonsWhileNotFocused()
         App.Do(
             Sub(f)
                 Dim icon = f.NotifyIcon1.Icon
@@ -173,7 +173,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C14_Solo_EnterRoomAndRoomEntered_ShowWordCheckAndOptionsTheFirstTime()
+    Public Sub Solo_EnterRoomAndRoomEntered_ShowWordCheckAndOptionsTheFirstTime()
         App.Do(Sub(f) f.EnterRoom("en"))
         Assert.Contains("/Cynevex-en.html?oo=1&autostart=True&", App.Url)
         Settings.OptionsOK = False
@@ -189,7 +189,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C15_LoadSalle_OpensTheRoomOnTheLiveServer()
+    Public Sub LoadSalle_OpensTheRoomOnTheLiveServer()
         App.Do(Sub(f) f.LoadSalle("salon2"))
         Assert.StartsWith("http://site2.example/salon2/index.php?lng=fr&start=home&", App.Url)
         Assert.True(App.Do(Function(f) f.Browser.Visible))
@@ -197,7 +197,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C16_Update_AskedExplicitlyAndUpToDate_SaysVersionOK()
+    Public Sub Update_AskedExplicitlyAndUpToDate_SaysVersionOK()
         App.Boxes.Clear()
         App.Do(Sub(f) f.CheckUpdate(True))
         App.Until(Function() App.Boxes.Count > 0)
@@ -205,7 +205,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub C16_Update_NewerVersion_YesDownloadsAndStartsTheInstaller_AndTheProgramEnds()
+    Public Sub Update_NewerVersion_YesDownloadsAndStartsTheInstaller_AndTheProgramEnds()
         Dim psi As New ProcessStartInfo("mono", """" & IO.Path.Combine(Dir, "Cynevex.Tests.exe") & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("http_proxy") = "http://127.0.0.1:" & StartServer("Version=9.9.9")
         psi.EnvironmentVariables("XDG_DATA_HOME") = NewFolder()

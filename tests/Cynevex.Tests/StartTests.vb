@@ -1,4 +1,4 @@
-' C1 (start) and C17 (settings kept): the program's own start, My.Application, which creates frmMain,
+' The start and the settings kept: the program's own start, My.Application, which creates frmMain,
 ' run on the tests' window thread until the test closes the window.
 Public Class StartTests
 

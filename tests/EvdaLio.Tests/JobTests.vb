@@ -3,7 +3,7 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Each job E1-E10 from its start, as the host or the program reaches it: what runs, and the hidden
+''' Each job from its start, as the host or the program reaches it: what runs, and the hidden
 ''' string where it stops.
 ''' </summary>
 Public Class JobTests
@@ -19,11 +19,11 @@ Public Class JobTests
     End Function
 
     ''' <summary>
-    ''' E1: the host sets the page's address, creates App and raises Startup; the start stops on the
+    ''' The host sets the page's address, creates App and raises Startup; the start stops on the
     ''' settings' first key, before any root visual is set.
     ''' </summary>
     <Fact>
-    Public Sub E1_StartStopsOnTheSettingsKey()
+    Public Sub StartStopsOnTheSettingsKey()
         HtmlPage.Document.DocumentUri = New Uri("http://127.0.0.1/EvdaLio.html?o=1&g=150")
         Dim application As New App()
         Dim ex As Exception = StopOf(Sub() application.RaiseStartup(New StartupEventArgs()))
@@ -33,11 +33,11 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
-    ''' E1: an error the application leaves unhandled is marked handled and thrown in the page's
+    ''' An error the application leaves unhandled is marked handled and thrown in the page's
     ''' script, its double quotes made single and its line breaks made &lt;br/&gt;.
     ''' </summary>
     <Fact>
-    Public Sub E1_UnhandledErrorGoesToThePage()
+    Public Sub UnhandledErrorGoesToThePage()
         Dim script As String = Nothing
         HtmlPage.ScriptHost = Function(code, args)
                                   script = code
@@ -57,23 +57,23 @@ Public Class JobTests
     ''' Where the other jobs stop, from the entry the program uses: the hidden string's id.
     ''' </summary>
     <Theory>
-    <InlineData("E2 Table", -2087662150)>
-    <InlineData("E2 Placement.ToString", -2087662295)>
-    <InlineData("E3 Chevalet", -2087662150)>
-    <InlineData("E4 Tchat", -2087659035)>
-    <InlineData("E5 Joueur", -2087661448)>
-    <InlineData("E6 Aide", -2087659035)>
-    <InlineData("E7 Options", -2087662150)>
-    <InlineData("E7 OptionsTable", -2087662150)>
-    <InlineData("E7 OptionsUI", -2087662150)>
-    <InlineData("E8 AppSettings", -2087662150)>
-    <InlineData("E9 AlphabetTable", -2087659035)>
-    <InlineData("E9 Lobby", -2087662150)>
-    <InlineData("E10 CanFormWithBlanks", -2087659035)>
-    <InlineData("E10 BuildCombinationTable", -2087662150)>
+    <InlineData("Table", -2087662150)>
+    <InlineData("Placement.ToString", -2087662295)>
+    <InlineData("Chevalet", -2087662150)>
+    <InlineData("Tchat", -2087659035)>
+    <InlineData("Joueur", -2087661448)>
+    <InlineData("Aide", -2087659035)>
+    <InlineData("Options", -2087662150)>
+    <InlineData("OptionsTable", -2087662150)>
+    <InlineData("OptionsUI", -2087662150)>
+    <InlineData("AppSettings", -2087662150)>
+    <InlineData("AlphabetTable", -2087659035)>
+    <InlineData("Lobby", -2087662150)>
+    <InlineData("CanFormWithBlanks", -2087659035)>
+    <InlineData("BuildCombinationTable", -2087662150)>
     Public Sub JobStopsOnItsHiddenString(ByVal entry As String, ByVal id As Integer)
         Dim start As Action
-        Select Case entry.Split(" "c)(1)
+        Select Case entry
             Case "Table" : start = Sub() GC.KeepAlive(New Table())
             Case "Placement.ToString" : start = Sub() Call New Placement("chat", 6, 3, True).ToString()
             Case "Chevalet" : start = Sub() GC.KeepAlive(New Chevalet())
@@ -97,19 +97,19 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
-    ''' E4: the chat's smiley patterns, shared by every chat, are set up before any chat exists.
+    ''' The chat's smiley patterns, shared by every chat, are set up before any chat exists.
     ''' </summary>
     <Fact>
-    Public Sub E4_SmileyPatternsAreSetUp()
+    Public Sub SmileyPatternsAreSetUp()
         Tchat.InitializePatterns()
     End Sub
 
     ''' <summary>
-    ''' E5: a player's word list: each word carries the hand cursor (it can be clicked for its
+    ''' A player's word list: each word carries the hand cursor (it can be clicked for its
     ''' definition), a separator carries none.
     ''' </summary>
     <Fact>
-    Public Sub E5_WordListMarksWordsClickable()
+    Public Sub WordListMarksWordsClickable()
         Dim list As New WordList()
         list.AddWord("chat")
         list.AddSeparator()
@@ -119,12 +119,12 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
-    ''' E10 (the robot's move, as WordGrid.RunSearch joins it): the rack's word is fitted in the
+    ''' The robot's move, as WordGrid.RunSearch joins it: the rack's word is fitted in the
     ''' centre row, placed, its rack letters taken, scored, and given the edge bonus; placements sort
     ''' highest score first.
     ''' </summary>
     <Fact>
-    Public Sub E10_RobotMoveIsFittedPlacedAndScored()
+    Public Sub RobotMoveIsFittedPlacedAndScored()
         RuleTests.NewBoard()
         AnagramSolver.BaseLetters = "achtxyz"
         Placement.RackText = "chatxyz"
