@@ -158,7 +158,7 @@ Partial Public NotInheritable Class Grille
     ''' </summary>
     Private Sub BuildBoard()
         Dim couleurFondCentre As New SolidColorBrush(Color.FromArgb(255, 143, 188, 143))
-        Dim couleurMauve As SolidColorBrush = New SolidColorBrush(Colors.Black)
+        Dim couleurNoire As New SolidColorBrush(Colors.Black)
         Dim couleurJaune As SolidColorBrush = UiHelpers.BrushFromHex(EncryptedResources.LoadString(-2087660877))
         Dim transparent As New SolidColorBrush(Colors.Transparent)
         '
@@ -178,7 +178,7 @@ Partial Public NotInheritable Class Grille
                     Dim bord As New Border
                     With bord
                         .BorderThickness = New Thickness(1, 1, 0, 0)
-                        .BorderBrush = couleurMauve
+                        .BorderBrush = couleurNoire
                         .SetValue(Grid.RowProperty, i)
                         .SetValue(Grid.ColumnProperty, j)
                     End With
